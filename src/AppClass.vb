@@ -97,7 +97,7 @@ Public Class AppClass
 
         Settings.LoadSettings()
 
-        ChDrive(dir)
+        If Mid(dir, 2, 1) = ":" Then ChDrive(dir)
         ChDir(dir)
 
         Init_UtilModule()

@@ -249,7 +249,7 @@ End Class
 #End Region
 #Enable Warning BC42105 ' Function doesn't return a value on all code paths
 
-Public Class Util_EventsClass
+Partial Public Class Util_EventsClass
 
     Public Enum EventTypeEnum
         NONE

@@ -38,7 +38,7 @@ Public Class ClockClass
         If Paused = True Then
             ' Back-dates the start so counting resumes at lSetTime. Example: beat 6 at 2 beats per
             ' second gives sTime = Timer - 3.
-            sTime = Timer - (lSetTime / beatsPerSecond)
+            sTime = DateAndTime.Timer - (lSetTime / beatsPerSecond)
             Paused = False
         End If
     End Sub
@@ -51,7 +51,7 @@ Public Class ClockClass
     Public Sub SetTime(ByVal NewTime As Double)
         lSetTime = NewTime
         If Paused = False Then
-            sTime = Timer - (lSetTime / beatsPerSecond)
+            sTime = DateAndTime.Timer - (lSetTime / beatsPerSecond)
         End If
     End Sub
 
@@ -61,7 +61,7 @@ Public Class ClockClass
                 CurTime = lSetTime
             Else
                 'Check for new day
-                Dim CuTime As Double = Timer
+                Dim CuTime As Double = DateAndTime.Timer
                 ' Timer counts seconds since midnight and wraps to 0. Example: sTime 86390 with
                 ' Timer 5 gives sTime -10, i.e. 15 s elapsed.
                 If CuTime < sTime Then

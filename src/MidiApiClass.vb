@@ -121,10 +121,9 @@ Public Class MidiApiClass
         If CompatibilityMode = False Then
             Dim insBufAddress As IntPtr
             insBufAddress = Marshal.AllocHGlobal(100)
-            ' Only the 16 GUID bytes are copied into the buffer. The import takes the buffer
-            ' address as a 32-bit Integer.
+            ' Only the 16 GUID bytes are copied into the buffer.
             Marshal.Copy(OutputDeviceInfo(deviceI).GUID, 0, insBufAddress, 16)
-            If dllActivateDevice(insBufAddress.ToInt32) = 0 Then
+            If dllActivateDevice(insBufAddress) = 0 Then
                 ' A refused activation leaves no active device, not the one that was active
                 ' before.
                 CurActivatedDevice = -1
@@ -177,7 +176,7 @@ Public Class MidiApiClass
         Dim total_dev_n As Integer
         mem1 = Marshal.AllocHGlobal(10000)
         ' The DLL fills the buffer and returns how many device records it wrote.
-        total_dev_n = dllGetDeviceInfo(mem1.ToInt32) 'Retrieve buffer information
+        total_dev_n = dllGetDeviceInfo(mem1) 'Retrieve buffer information
         'We dimension the struct after retrieving
         ReDim OutputDeviceInfo(0 To total_dev_n)
         Marshal.Copy(mem1, buf1, 0, 10000)
@@ -873,11 +872,11 @@ Public Class MidiApiClass
 
     ''' <param name="ArrayAddress">The output device information buffer(array of Structs). Buffer must be at least 216 * MaxDevices</param>
     <System.Runtime.InteropServices.DllImport("dxmidi.dll", CharSet:=System.Runtime.InteropServices.CharSet.Ansi, EntryPoint:="_Z13GetDeviceInfoP17deviceInfo_Struct@4", ExactSpelling:=True, SetLastError:=True)> _
-    Private Shared Function dllGetDeviceInfo(ByVal ArrayAddress As Integer) As Integer
+    Private Shared Function dllGetDeviceInfo(ByVal ArrayAddress As IntPtr) As Integer
     End Function
 
     <System.Runtime.InteropServices.DllImport("dxmidi.dll", CharSet:=System.Runtime.InteropServices.CharSet.Ansi, EntryPoint:="_Z14ActivateDevicePi@4", ExactSpelling:=True, SetLastError:=True)> _
-    Private Shared Function dllActivateDevice(ByVal GUIDAddress As Integer) As Integer
+    Private Shared Function dllActivateDevice(ByVal GUIDAddress As IntPtr) As Integer
     End Function
 
     <System.Runtime.InteropServices.DllImport("dxmidi.dll", CharSet:=System.Runtime.InteropServices.CharSet.Ansi, EntryPoint:="_Z9msgNoteOniii@12", ExactSpelling:=True, SetLastError:=True)> _

@@ -74,7 +74,7 @@ Public Class RiffParserClass
     ''' Returns a new copy; changing it leaves the list alone. An index outside the list gives
     ''' Nothing.
     ''' </summary>
-    Public ReadOnly Property Chunk(ByVal Index As Integer) As ChunkInfoCLASS
+    Default Public ReadOnly Property Chunk(ByVal Index As Integer) As ChunkInfoCLASS
         Get
             Try
                 Chunk = New ChunkInfoCLASS With {.ID = ChunkList(Index).ID, .ExtraId = ChunkList(Index).ExtraData, .OwnerChunkIndex = ChunkList(Index).OwnerChunkI, .DataSize = ChunkList(Index).DataSize, .OrderN = ChunkList(Index).order, .DataOffset = ChunkList(Index).Data_FilePos}

@@ -48,7 +48,7 @@ Partial Public Class frmMain
                 Dim MenuRoot As New MenuItem(MenuCaption)
 
                 For k As Integer = 0 To 11
-                    Dim m As New MenuItem(Util_Chords.Global_Notes(k), AddressOf mnuChordEventHandler)
+                    Dim m As New MenuItem(Util_Chords.Global_Notes(k), mnuChordEventHandler)
                     ' Str puts a leading space before non-negative numbers, so the tag reads like
                     ' " 2: 5". CInt in the click handler ignores the spaces.
                     m.Tag = Str(i) & ":" & Str(k)

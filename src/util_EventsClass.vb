@@ -2,7 +2,7 @@
 ''' A channel's note and chord objects in stored order, with a playback cursor. _NextEventPos is the
 ''' index GetNextEvent returns next; _CurEventPos is the index it returned last.
 ''' </summary>
-Public Class Util_EventsClass
+Partial Public Class Util_EventsClass
 
 #Region "Public Objects"
     'event objects
@@ -108,24 +108,6 @@ Public Class Util_EventsClass
         Next
 
         Return retval
-    End Function
-
-    Enum EventTypeEnum
-        Note
-        Chord
-        None
-    End Enum
-    ''' <summary>
-    ''' Anything that is not a note or a chord, including Nothing, is None.
-    ''' </summary>
-    Public Shared Function GetEventType(ByVal cEvent As Object) As EventTypeEnum
-        If TypeOf (cEvent) Is ChEvent_Note_Class Then
-            Return EventTypeEnum.Note
-        ElseIf TypeOf (cEvent) Is ChEvent_Chord_Class Then
-            Return EventTypeEnum.Chord
-        Else
-            Return EventTypeEnum.None
-        End If
     End Function
 
     ''' <summary>

@@ -50,7 +50,7 @@ Namespace DLS
         CONN_TRN_CONCAVE = &H1
     End Enum
 
-    Structure RangeStruct
+    Public Structure RangeStruct
         ' a range of values
         Dim Low As Short
         Dim High As Short

@@ -90,7 +90,7 @@ Public Class DLS_Collection_Class
         Public Function GetInstrument_byPatch(InstN As Integer, BankN As Integer, isDrums As Boolean) As DLS_Instrument
             For Each Item As DLS_Instrument In Instruments
                 'Finds the Instrument with the same type and patch number
-                If Item.MidiBank = BankN And Item.MidiInstrumentN = InstN And Item.isDrums = isDrums Then Return Item
+                If (Item.MidiBank And &H7FFFFFFF) = BankN And Item.MidiInstrumentN = InstN And Item.isDrums = isDrums Then Return Item
             Next
             Return Nothing
         End Function

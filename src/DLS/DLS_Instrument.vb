@@ -80,7 +80,7 @@ Public Class DLS_Instrument
                     Case "insh"
                         f.ReadData_SetPosition(wI)
                         ' The first Int32 of the header is read and discarded.
-                        f.ReadData_Int32()
+                        f.ReadData_Int32(Nothing)
                         f.ReadData_Int32(pMidiBank)
                         f.ReadData_Int32(pMidiInstrumentN)
                         ' MidiBank keeps this bit, so the bank of a drum instrument reads as a

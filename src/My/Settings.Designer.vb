@@ -58,7 +58,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("d:\program\little piano\data")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("{AppEXE}\data")>  _
         Public Property DllPath() As String
             Get
                 Return CType(Me("DllPath"),String)
@@ -70,7 +70,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("d:\program\little piano\data\images")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("{AppEXE}\data\images")>  _
         Public Property ImagesPath() As String
             Get
                 Return CType(Me("ImagesPath"),String)
@@ -82,7 +82,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("d:\program\little piano\data\patterns\drums")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("{AppEXE}\data\patterns\drums")>  _
         Public Property DrumsPatternsPath() As String
             Get
                 Return CType(Me("DrumsPatternsPath"),String)
@@ -94,7 +94,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("d:\program\little piano\config.xml")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("{AppEXE}\config.xml")>  _
         Public Property IniPath() As String
             Get
                 Return CType(Me("IniPath"),String)
@@ -106,7 +106,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("D:\Program\little piano\Help\little piano.chm")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("{AppEXE}\help\little piano.html")>  _
         Public Property HelpFile() As String
             Get
                 Return CType(Me("HelpFile"),String)
