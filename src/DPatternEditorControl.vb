@@ -34,16 +34,17 @@ Public Class DPatternEditorControl
     Private Changed As Boolean
     Private wDefaultName As String = ""
 
-    Private WithEvents Grid As New PictureBox With {.Location = New Point(0, 30), .BackColor = Color.White, .Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right}
+    Private WithEvents Grid As New PictureBox With {.Dock = DockStyle.Fill, .BackColor = Color.White}
+    Private TopBar As New Panel With {.Dock = DockStyle.Top, .Height = 30}
     Private LabelName As New Label With {.Location = New Point(0, 6), .AutoSize = True}
-    Private VolumeSlider As New TrackBar With {.Location = New Point(180, 0), .Width = 130, .Minimum = 1, .Maximum = 127, .Value = 100, .TickStyle = TickStyle.None}
+    Private VolumeSlider As New TrackBar With {.Location = New Point(180, 2), .Width = 130, .AutoSize = False, .Height = 26, .Minimum = 1, .Maximum = 127, .Value = 100, .TickStyle = TickStyle.None}
     Private WithEvents BtnSave As New Button With {.Text = "Save", .Location = New Point(320, 2), .Width = 70}
     Private WithEvents BtnClose As New Button With {.Text = "Close", .Location = New Point(395, 2), .Width = 70}
     Private WithEvents PlayTimer As New Timer With {.Interval = 5}
 
     Public Sub New()
-        Grid.Size = New Size(Width, Height - 30)
-        Controls.AddRange(New Control() {LabelName, VolumeSlider, BtnSave, BtnClose, Grid})
+        TopBar.Controls.AddRange(New Control() {LabelName, VolumeSlider, BtnSave, BtnClose})
+        Controls.AddRange(New Control() {Grid, TopBar})
     End Sub
 
     Public Property AllowSave As Boolean
@@ -266,7 +267,7 @@ Public Class DPatternEditorControl
         Next
     End Sub
 
-    Private Sub DPatternEditorControl_Resize(sender As Object, e As EventArgs) Handles Me.Resize
-        Grid.Size = New Size(Width, Math.Max(Height - 30, 1))
+    Private Sub Grid_Resize(sender As Object, e As EventArgs) Handles Grid.Resize
+        Grid.Invalidate()
     End Sub
 End Class
