@@ -1,0 +1,49 @@
+Imports System.Diagnostics
+
+<Collection("App")>
+Public Class ExportToAudioTests
+    ''' <summary>
+    ''' Decodes an audio file to 44100 Hz mono 16-bit samples with ffmpeg.
+    ''' </summary>
+    Private Function Decode(ByVal FileName As String) As Short()
+        Dim Info As New ProcessStartInfo("ffmpeg", "-loglevel error -i """ & FileName & """ -f s16le -ac 1 -ar 44100 -") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p As Process = Process.Start(Info), Pcm As New MemoryStream
+            p.StandardOutput.BaseStream.CopyTo(Pcm)
+            p.WaitForExit()
+            Dim Samples(CInt(Pcm.Length \ 2) - 1) As Short
+            Buffer.BlockCopy(Pcm.ToArray(), 0, Samples, 0, Samples.Length * 2)
+            Return Samples
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ANoteAtBeat4At120BPMSoundsTwoSecondsIntoTheWMAFile()
+        Dim Project As New ProjectClass(Global_MidiOutputObj)
+        Project.BPM = 120
+        Dim Events As New List(Of MidiEvent) From {
+            New MidiEvent(1L, -3, 192, 0, 0, 0),
+            New MidiEvent(2L, 4, 144, 60, 100, 0),
+            New MidiEvent(3L, 5, 128, 60, 100, 0)}
+        Dim FileName As String = Path.Combine(Path.GetTempPath(), "export.wma")
+        File.Delete(FileName)
+
+        Assert.True(New ExportToAudio().ExportToFile(FileName, Events, Project))
+
+        Dim Samples As Short() = Decode(FileName)
+        Dim FirstSound As Integer = Array.FindIndex(Samples, Function(s) Math.Abs(s) > 300)
+        Assert.InRange(FirstSound / 44100, 1.95, 2.1)
+        ' The note (half a second) and a tail to let it release.
+        Assert.InRange(Samples.Length / 44100, 2.5, 5)
+    End Sub
+
+    <Fact>
+    Public Sub AMissingDLSCollectionGivesFalse()
+        Dim DataPath As String = MiniPiano.My.Settings.DllPath
+        MiniPiano.My.Settings.DllPath = Path.Combine(Path.GetTempPath(), "no-such-folder")
+        Try
+            Assert.False(ActiveProject.ExportToAudioFile(Path.Combine(Path.GetTempPath(), "none.wma")))
+        Finally
+            MiniPiano.My.Settings.DllPath = DataPath
+        End Try
+    End Sub
+End Class
