@@ -466,7 +466,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub ContentsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ContentsToolStripMenuItem.Click
-        Help.ShowHelp(Me, Util_Class.GetAbsolutePath(My.Settings.HelpFile), HelpNavigator.TableOfContents)
+        Help.ShowHelp(Me, Util_Class.GetAbsolutePath(My.Settings.HelpFile))
     End Sub
 
     Private Sub LinkLabel1_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
