@@ -582,6 +582,7 @@ Public Class ProjectClass
             Do Until xmlTextReader.IsStartElement("Project") Or xmlTextReader.EOF
                 xmlTextReader.Read()
             Loop
+            If xmlTextReader.EOF Then Throw New XmlException("Project element not found")
         Catch xmlerror
             MsgBox("Error loading file" & vbNewLine & "Project element not found", MsgBoxStyle.Critical)
             Return False

@@ -1,0 +1,80 @@
+<Collection("App")>
+Public Class FileTests
+    Private Const KeyQ As Integer = 16
+    Private Const KeyZ As Integer = 44
+
+    Private Sub RecordKeys(ParamArray ScanCodes() As Integer)
+        frmMainObj.BtnRec.PerformClick()
+        For Each ScanCode In ScanCodes
+            AppFixture.SendKey(ScanCode, True)
+            AppFixture.RunFor(0.3)
+            AppFixture.SendKey(ScanCode, False)
+        Next
+        frmMainObj.BtnStop.PerformClick()
+    End Sub
+
+    Private Function TempFile(ByVal Name As String) As String
+        Return Path.Combine(Path.GetTempPath(), Name)
+    End Function
+
+    <Fact>
+    Public Sub ASavedProjectOpensWithTheSameSettingsEventsAndPattern()
+        CreateNewProject()
+        frmMainObj.TabControl2.SelectedTab = frmMainObj.TabPageDrumPattern
+        frmMainObj.ListBox2.SelectedItem = "Rock Beat"
+        frmMainObj.btnDP_Play.PerformClick()
+        frmMainObj.BtnChannel3.PerformClick()
+        frmMainObj.ListBox1.SelectedIndex = 40
+        frmMainObj.TrackBar1.Value = 50
+        frmMainObj.TrackBar2.Value = 150
+        RecordKeys(KeyQ, KeyZ)
+        ActiveProject.BPM = 140
+        ActiveProject.KeyboardChordSettings(0).Caption = "C!"
+        frmMainObj.ComboKeyboarPresets.SelectedIndex = 1
+        Dim FileName As String = TempFile("roundtrip.lpiano")
+        Assert.True(ActiveProject.SaveProject(FileName))
+        Dim Saved As ProjectClass = ActiveProject
+
+        LoadProject(FileName)
+        Assert.NotSame(Saved, ActiveProject)
+        Assert.Equal(140, ActiveProject.BPM)
+        Assert.Equal("Notes only (2 rows)", ActiveProject.KeyboardPreset)
+        Assert.Equal("2", ActiveProject.SelectedChannel)
+        Assert.Equal("C!", ActiveProject.KeyboardChordSettings(0).Caption)
+        Assert.Equal(Saved.DrumPattern_XMLString, ActiveProject.DrumPattern_XMLString)
+        Assert.Equal("Rock Beat", ActiveProject.DrumPattern_FileName)
+        Dim Channel As ChannelClass = ActiveProject.Util_GetChannelByKEY("2")
+        Assert.Equal({40, 64, 95, 2}, {Channel.PatchN, Channel.Volume, Channel.Pan, Channel.Events.TotalEvents})
+        Assert.Equal(Util_Class.GetXMLString_FromOBJ(Saved.Util_GetChannelByKEY("2"), "C"), Util_Class.GetXMLString_FromOBJ(Channel, "C"))
+        Assert.Equal(" 3: Violin", frmMainObj.BtnChannel3.Text)
+    End Sub
+
+    <Fact>
+    Public Sub UnsavedChangesAreAskedAboutOnNew()
+        CreateNewProject()
+        RecordKeys(KeyQ)
+        Dim Changed As ProjectClass = ActiveProject
+        AppFixture.AnswerDialog(DialogResult.Cancel)
+        frmMainObj.MnuNewFile.PerformClick()
+        Assert.Same(Changed, ActiveProject)
+
+        Changed.Filename = TempFile("asked.lpiano")
+        AppFixture.AnswerDialog(DialogResult.Yes)
+        frmMainObj.MnuNewFile.PerformClick()
+        Assert.NotSame(Changed, ActiveProject)
+        Assert.False(Changed.FileChanged)
+        Assert.True(File.Exists(Changed.Filename))
+    End Sub
+
+    <Fact>
+    Public Sub AFileThatIsNotAProjectLeavesTheCurrentOneOpen()
+        CreateNewProject()
+        Dim Current As ProjectClass = ActiveProject
+        Dim FileName As String = TempFile("not-a-project.lpiano")
+        File.WriteAllText(FileName, "<DrumPattern><BeatsPerBar>4</BeatsPerBar></DrumPattern>")
+        AppFixture.AnswerDialog(DialogResult.OK)
+        LoadProject(FileName)
+        Assert.Same(Current, ActiveProject)
+        Assert.True(Current.Activated)
+    End Sub
+End Class
