@@ -941,9 +941,10 @@ EXIT_DO:
 
     ''' <summary>
     ''' Stores the channel's current events as XML before a change. For an unknown channel key or
-    ''' for type Other nothing is pushed, but Undo_UpdateLabels is still raised.
+    ''' for type Other nothing is pushed, but Undo_UpdateLabels is still raised. A new change clears
+    ''' the redo stack; undo and redo keep it.
     ''' </summary>
-    Public Sub undo_AddUNDO(ByVal UndoType As UndoClass.UndoType_Enum, ByVal Caption As String, ByVal ChannelKey As String)
+    Public Sub undo_AddUNDO(ByVal UndoType As UndoClass.UndoType_Enum, ByVal Caption As String, ByVal ChannelKey As String, Optional ByVal ClearRedo As Boolean = True)
         Dim curUndo As UndoClass
         Select Case UndoType
             Case UndoClass.UndoType_Enum.ChannelEventChange
@@ -959,7 +960,7 @@ EXIT_DO:
 
                         'add to the undo collection
                         Me.UndoCol.Push(curUndo)
-                        Me.RedoCol.Clear()
+                        If ClearRedo Then Me.RedoCol.Clear()
                     End With
                 End If
         End Select
@@ -974,7 +975,7 @@ EXIT_DO:
     Public Sub undo_UNDO()
         If Me.UndoCol.Count <= 0 Then Exit Sub
         Dim LastUndo As UndoClass = Me.UndoCol.Pop
-        Me.undo_AddUNDO(LastUndo.UndoType, LastUndo.Caption, LastUndo.ChannelKey)
+        Me.undo_AddUNDO(LastUndo.UndoType, LastUndo.Caption, LastUndo.ChannelKey, False)
 
         ' Pops the snapshot that undo_AddUNDO just pushed, which is the current state, and keeps
         ' it for redo.
@@ -986,13 +987,13 @@ EXIT_DO:
     End Sub
 
     ''' <summary>
-    ''' Saves the current state onto UndoCol through undo_AddUNDO, which also clears RedoCol, and
-    ''' then restores the redo snapshot.
+    ''' Saves the current state onto UndoCol through undo_AddUNDO, and then restores the redo
+    ''' snapshot.
     ''' </summary>
     Public Sub undo_REDO()
         If Me.RedoCol.Count <= 0 Then Exit Sub
         Dim LastRedo As UndoClass = Me.RedoCol.Pop
-        Me.undo_AddUNDO(LastRedo.UndoType, LastRedo.Caption, LastRedo.ChannelKey)
+        Me.undo_AddUNDO(LastRedo.UndoType, LastRedo.Caption, LastRedo.ChannelKey, False)
 
         Me.undo_RestoreState(LastRedo)
 
