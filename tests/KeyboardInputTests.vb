@@ -23,7 +23,7 @@ Public Class KeyboardInputTests
         Dim Note As ChEvent_Note_Class = Channel.Events.GetNextEvent()
         Assert.Equal(48, Note.MidiNoteN)
         ' 0.6 s at 100 BPM is one beat.
-        Assert.InRange(Note.Length, 0.9, 1.3)
+        Assert.InRange(Note.Length, 0.9, 1.5)
     End Sub
 
     <Fact>

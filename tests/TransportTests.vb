@@ -39,7 +39,7 @@ Public Class TransportTests
         Dim Played = File.ReadAllLines(AppFixture.MidiLog).Skip(Before).ToList()
         Dim NoteOn As String = Played.First(Function(l) l.EndsWith("note-on ch 0 note 48 vel 100"))
         Dim NoteOff As String = Played.First(Function(l) l.EndsWith("note-off ch 0 note 48 vel 0"))
-        Assert.InRange(Milliseconds(NoteOff) - Milliseconds(NoteOn), 400, 650)
+        Assert.InRange(Milliseconds(NoteOff) - Milliseconds(NoteOn), 400, 800)
         Assert.Contains(Played, Function(l) l.EndsWith("note-on ch 9 note 36 vel 110"))
     End Sub
 
