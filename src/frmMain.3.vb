@@ -244,7 +244,7 @@ Partial Public Class frmMain
 
             OpenFileDialog1.FileName = ""
             OpenFileDialog1.AddExtension = True
-            OpenFileDialog1.DefaultExt = Replace("*.lpiano", ".", "")
+            OpenFileDialog1.DefaultExt = Replace("*.lpiano", "*.", "")
             OpenFileDialog1.Filter = "Little Piano Project|**.lpiano"
             OpenFileDialog1.RestoreDirectory = True
             OpenFileDialog1.CheckFileExists = True
@@ -303,7 +303,7 @@ Partial Public Class frmMain
 
         SaveFileDialog1.Title = "Save As..."
         SaveFileDialog1.AddExtension = True
-        SaveFileDialog1.DefaultExt = Replace("*.lpiano", ".", "")
+        SaveFileDialog1.DefaultExt = Replace("*.lpiano", "*.", "")
         SaveFileDialog1.Filter = "Little Piano Project|**.lpiano"
         SaveFileDialog1.RestoreDirectory = True
 

@@ -31,6 +31,10 @@ Public Class FileTests
         ActiveProject.BPM = 140
         ActiveProject.KeyboardChordSettings(0).Caption = "C!"
         frmMainObj.ComboKeyboarPresets.SelectedIndex = 1
+        AppFixture.AnswerDialog(DialogResult.Cancel)
+        frmMainObj.MnuSaveAs.PerformClick()
+        ' A name typed without extension gets .lpiano.
+        Assert.Equal("lpiano", frmMainObj.SaveFileDialog1.DefaultExt)
         Dim FileName As String = TempFile("roundtrip.lpiano")
         Assert.True(ActiveProject.SaveProject(FileName))
         Dim Saved As ProjectClass = ActiveProject
