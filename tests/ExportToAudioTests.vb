@@ -17,12 +17,14 @@ Public Class ExportToAudioTests
     End Function
 
     <Fact>
-    Public Sub ANoteAtBeat4At120BPMSoundsTwoSecondsIntoTheWMAFile()
+    Public Sub ANoteAndADrumHitAtBeat4At120BPMSoundTwoSecondsIntoTheWMAFile()
         Dim Project As New ProjectClass(Global_MidiOutputObj)
         Project.BPM = 120
         Dim Events As New List(Of MidiEvent) From {
             New MidiEvent(1L, -3, 192, 0, 0, 0),
+            New MidiEvent(4L, -3, 201, 0, 0, 0),
             New MidiEvent(2L, 4, 144, 60, 100, 0),
+            New MidiEvent(5L, 4, 153, 36, 100, 0),
             New MidiEvent(3L, 5, 128, 60, 100, 0)}
         Dim FileName As String = Path.Combine(Path.GetTempPath(), "export.wma")
         File.Delete(FileName)
