@@ -30,12 +30,10 @@ Public Class frmConfig
     End Sub
 
     Private Sub BtnOK_Click(sender As Object, e As EventArgs) Handles BtnOK.Click
-        For Each OutputDev In Global_MidiOutputObj.OutputDeviceInfo
-            If OutputDev.Description <> "" AndAlso OutputDev.Description = ListDevices.SelectedItem Then
-                If Global_MidiOutputObj.ActivateDevice(OutputDev.Index) Then App.Settings.MidiOutputDeviceNAME = OutputDev.Description
-                Exit For
-            End If
-        Next
+        ' The list holds only listed device names, so the lookup by name finds the chosen one.
+        If ListDevices.SelectedItem IsNot Nothing AndAlso Global_MidiOutputObj.ActivateDeviceByName(ListDevices.SelectedItem) Then
+            App.Settings.MidiOutputDeviceNAME = ListDevices.SelectedItem
+        End If
         DialogResult = DialogResult.OK
     End Sub
 End Class
