@@ -585,6 +585,7 @@ Public Class ProjectClass
             If xmlTextReader.EOF Then Throw New XmlException("Project element not found")
         Catch xmlerror
             MsgBox("Error loading file" & vbNewLine & "Project element not found", MsgBoxStyle.Critical)
+            xmlTextReader.Close()
             Return False
         End Try
 
@@ -662,6 +663,7 @@ Public Class ProjectClass
             End If
         Loop
 EXIT_DO:
+        xmlTextReader.Close()
 
         Return True
     End Function

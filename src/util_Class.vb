@@ -74,7 +74,7 @@ Friend Class Util_Class
     ''' </summary>
     Public Shared Function Get_MMSS_Caption(ByVal Seconds As Double, Optional ByVal DisplayHH As Boolean = False) As String
         Dim Min As Integer = Int(Seconds / 60)
-        Dim sec As Integer = Seconds - (Min * 60)
+        Dim sec As Integer = Int(Seconds - (Min * 60))
         Dim wH As String = ""
         If DisplayHH = True Then wH = ".0"
         Return Format(Min, "00") & ":" & Format(sec, "00" & wH)

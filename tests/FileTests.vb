@@ -54,6 +54,18 @@ Public Class FileTests
     End Sub
 
     <Fact>
+    Public Sub AnOpenedProjectSavesBackToItsOwnFile()
+        CreateNewProject()
+        RecordKeys(KeyQ)
+        Dim FileName As String = TempFile("reopened.lpiano")
+        Assert.True(ActiveProject.SaveProject(FileName))
+        LoadProject(FileName)
+        Assert.True(ActiveProject.SaveProject(FileName))
+        LoadProject(FileName)
+        Assert.Equal(1, ActiveProject.Util_GetChannelByKEY(ActiveProject.SelectedChannel).Events.TotalEvents)
+    End Sub
+
+    <Fact>
     Public Sub UnsavedChangesAreAskedAboutOnNew()
         CreateNewProject()
         RecordKeys(KeyQ)

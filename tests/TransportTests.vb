@@ -67,12 +67,13 @@ Public Class TransportTests
         ' The take ends about 1.4 beats in: 2.6 s at 32 BPM.
         frmMainObj.BtnForward.PerformClick()
         Assert.Equal(ActiveProject.GetProjectLength, ActiveProject.Clock.CurTime)
-        Assert.Equal("00:03", frmMainObj.LabelTimePos.Text)
+        Assert.Equal("00:02", frmMainObj.LabelTimePos.Text)
         frmMainObj.BtnBack.PerformClick()
         Assert.Equal(0, ActiveProject.Clock.CurTime)
         frmMainObj.BtnForward.PerformClick()
         frmMainObj.BtnRewind.PerformClick()
         Assert.Equal("00:00", frmMainObj.LabelTimePos.Text)
+        Assert.Equal("00:59", Util_Class.Get_MMSS_Caption(59.6))
     End Sub
 
     <Fact>
