@@ -65,26 +65,26 @@ Public Class AppClass
                     xrMidiSettings.Read()
                 End While
 
+                While xrMidiSettings.Read()
+                    'select element
+                    If xrMidiSettings.NodeType = Xml.XmlNodeType.Element Then
+                        ' Element names are matched without regard to case, but values are not.
+                        tmp = LCase(xrMidiSettings.Name)
+                        Select Case tmp
+                            Case LCase("MidiOutputDeviceNAME")
+                                MidiOutputDeviceNAME = xrMidiSettings.ReadString
+                            Case LCase("MidiCompatibilityMode")
+                                ' Only the exact text "True" turns the mode on, so "true" or "1" gives
+                                ' False. This matches what SaveSettings writes.
+                                MidiCompatibilityMode = IIf(xrMidiSettings.ReadString = "True", True, False)
+                        End Select
+                    End If
+                End While
             Catch ex As Exception
                 MsgBox(ex.Message, , "LoadSettings error")
+                If xrMidiSettings IsNot Nothing Then xrMidiSettings.Close()
                 Return False
             End Try
-
-            While xrMidiSettings.Read()
-                'select element
-                If xrMidiSettings.NodeType = Xml.XmlNodeType.Element Then
-                    ' Element names are matched without regard to case, but values are not.
-                    tmp = LCase(xrMidiSettings.Name)
-                    Select Case tmp
-                        Case LCase("MidiOutputDeviceNAME")
-                            MidiOutputDeviceNAME = xrMidiSettings.ReadString
-                        Case LCase("MidiCompatibilityMode")
-                            ' Only the exact text "True" turns the mode on, so "true" or "1" gives
-                            ' False. This matches what SaveSettings writes.
-                            MidiCompatibilityMode = IIf(xrMidiSettings.ReadString = "True", True, False)
-                    End Select
-                End If
-            End While
             xrMidiSettings.Close()
             Return True
         End Function

@@ -58,7 +58,7 @@ Public Class ChEvent_Note_Class
         Get
             If wIsVariableOctave = True Then
                 ' NoteN is relative to the octave: NoteN 4 in octave 5 gives 64.
-                MidiNoteN = Math.Abs(NoteN) + (wOctave * 12)
+                MidiNoteN = NoteN + (wOctave * 12)
             Else
                 ' With a fixed octave, NoteN already holds the absolute note.
                 MidiNoteN = NoteN

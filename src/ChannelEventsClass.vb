@@ -138,6 +138,13 @@ Public Class ChannelEventsClass
         If RemoveCount <= 0 Then Exit Sub
 
         EventsList.RemoveRange(StartIndex, RemoveCount)
+        ' Keeps the cursor on the same event, as AddEvent does; inside the removed block it moves
+        ' to the first event after it.
+        If SeekIndex >= EndIndex Then
+            SeekIndex -= RemoveCount
+        ElseIf SeekIndex > StartIndex Then
+            SeekIndex = StartIndex
+        End If
 
 
     End Sub

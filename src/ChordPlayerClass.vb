@@ -65,7 +65,7 @@ Public Class ChordPlayerClass
         Dim STime2 As Double
         STime2 = MusicTime
         If STime2 = -1 Then STime2 = STime + ChordTime
-        If STime2 = -1 Then Throw New ArgumentException("Both arguments are empty")
+        If MusicTime = -1 And ChordTime = -1 Then Throw New ArgumentException("Both arguments are empty")
 
         'Loop through all the notes and delete those who's event has played
         For Each N As ChEvent_Note_Class In ChordsNotesCollection
@@ -95,9 +95,9 @@ Public Class ChordPlayerClass
  
 
         ' Once the queue is empty, ChordEnded fires on every call while notes still sound, and
-        ' PlayFunction returns False.
+        ' PlayFunction returns True until the last of them is muted.
         If ChordsNotesCollection.Count = 0 Then
-            If MuteActiveNotes(wClock.CurTime) = False Then wDone = True
+            If MuteActiveNotes(wClock.CurTime) = False Then wDone = True Else PlayFunction = True
             RaiseEvent ChordEnded()
         Else
             'delayed note

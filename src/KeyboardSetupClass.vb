@@ -76,7 +76,7 @@ Public Class KeyboardSetupClass
     Public Sub CfgClearSetup()
         SyncLock SyncObj
             Dim I As Integer
-            For I = 0 To KeysEvent.GetUpperBound(0) - 1
+            For I = 0 To KeysEvent.GetUpperBound(0)
                 KeysEvent(I) = Nothing
             Next
         End SyncLock

@@ -367,6 +367,8 @@ Public Class MidiFileWritterClass
 					CompareTo = 1
 				ElseIf HighPriority And Not eTo.HighPriority Then 
 					CompareTo = -1
+				ElseIf eTo.HighPriority And Not HighPriority Then 
+					CompareTo = 1
 				Else
 					CompareTo = 0
 				End If

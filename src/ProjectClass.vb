@@ -638,12 +638,12 @@ Public Class ProjectClass
                             Catch ex As Exception
                                 tchKey = 0
                             End Try
-                            tchStr = Str(tchKey)
+                            tchStr = Trim(Str(tchKey))
                             For Each CurChannel As ChannelClass In Me.Channels
                                 If CurChannel.Key = tchStr Then
                                     ' On a duplicate key, Count + 1 is used instead, e.g. with 3
-                                    ' channels already loaded the key becomes Str(4).
-                                    tchStr = Str(Me.Channels.Count + 1) 'reassign an available key #
+                                    ' channels already loaded the key becomes "4".
+                                    tchStr = Trim(Str(Me.Channels.Count + 1)) 'reassign an available key #
                                     MsgBox("Duplicated channel key: " & tchStr & vbNewLine & "Key will be replaced")
                                     Exit For
                                 End If
@@ -889,7 +889,7 @@ EXIT_DO:
         If Me.isPlaying = True Or Me.isRecording = True Then Exit Sub
         Me.util_InitDrumPlayer()
 
-        If Me.DrumPlayer.BeatsPerBar = 0 Then Exit Sub
+        If Me.DrumPlayer.BeatsPerBar = 0 Then GoTo STOP_DRUMPLAYER
 
         ' Assigning to Integer rounds: 17 beats at 4 beats per bar gives 4.25, which becomes 4.
         ' The loop 0 to 4 then writes 5 repeats, covering up to beat 20.
@@ -928,6 +928,7 @@ EXIT_DO:
         Next
 
         ' Same shutdown as in Stop, because util_InitDrumPlayer started the thread again.
+STOP_DRUMPLAYER:
         Me.DrumPlayer.Stop()
         Me.DrumPlayerThread_StopFlag = True
         If Not Me.DrumPlayerThread Is Nothing Then

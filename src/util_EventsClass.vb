@@ -50,7 +50,7 @@ Partial Public Class Util_EventsClass
     Public Function DeleteEvent(ByVal pData As Object) As Boolean
         If Me._oEvents.Remove(pData) = True Then
             Me._FlagEventUpdated = True
-            Me.Seek(Me._CurEventPos)
+            Me.Seek(Util_EventsClass.GetEventStime(pData))
             RaiseEvent EventUpdated(pData)
 
             Return True
@@ -244,14 +244,15 @@ Partial Public Class Util_EventsClass
         Do While xmlTextReader.Read
             If xmlTextReader.NodeType = System.Xml.XmlNodeType.Element Then
                 Select Case LCase(xmlTextReader.Name)
-                    Case "Event"
+                    Case LCase("Event")
                         If xmlTextReader.MoveToAttribute("Item") Then 'get the attribute for the index
                             Dim pParts_Index As Integer = CInt(xmlTextReader.Value)
+                            curElementType = IIf(LCase(xmlTextReader.GetAttribute("Type")) = "chord", EventTypeEnum.Chord, EventTypeEnum.Note)
                             Select Case curElementType
                                 Case EventTypeEnum.Note
-                                    curEl = New ChEvent_Note_Class(xmlTextReader, pParts_Index, XMLNodeName)
+                                    curEl = New ChEvent_Note_Class(xmlTextReader, pParts_Index, "Event")
                                 Case EventTypeEnum.Chord
-                                    curEl = New ChEvent_Chord_Class(xmlTextReader, pParts_Index, XMLNodeName)
+                                    curEl = New ChEvent_Chord_Class(xmlTextReader, pParts_Index, "Event")
                             End Select
 
                             Me._oEvents.Add(curEl)
@@ -284,8 +285,10 @@ Partial Public Class Util_EventsClass
                 xmlTextWriter.WriteAttributeString("Item", curI)
                 Select Case Util_EventsClass.GetEventType(cEvent)
                     Case Util_EventsClass.EventTypeEnum.Note
+                        xmlTextWriter.WriteAttributeString("Type", "note")
                         CType(cEvent, ChEvent_Note_Class).SaveToXml(xmlTextWriter)
                     Case Util_EventsClass.EventTypeEnum.Chord
+                        xmlTextWriter.WriteAttributeString("Type", "chord")
                         CType(cEvent, ChEvent_Chord_Class).SaveToXml(xmlTextWriter)
                 End Select
                 xmlTextWriter.WriteEndElement()

@@ -66,6 +66,31 @@ Public Class FileTests
     End Sub
 
     <Fact>
+    Public Sub AnEventListSavesAndLoadsItsNotesAndChordsAndDeletingKeepsTheCursorInTime()
+        Dim List As New Util_EventsClass
+        For Each Stime In {10, 20, 30, 40}
+            List.AddObj(New ChEvent_Note_Class With {.NoteN = Stime, .Stime = Stime})
+        Next
+        List.AddObj(New ChEvent_Chord_Class(True) With {.Notes = "Fmt01: 0.0: 0", .Stime = 50})
+        Dim Text As New StringWriter
+        Using Writer As New Xml.XmlTextWriter(Text)
+            Writer.WriteStartElement("EventList")
+            List.SaveToXml(Writer)
+            Writer.WriteEndElement()
+        End Using
+        Dim Loaded As New Util_EventsClass
+        Loaded.LoadFromXml(New Xml.XmlTextReader(New StringReader(Text.ToString())), "EventList")
+        Assert.Equal(5, Loaded.TotalEvents)
+
+        Loaded.InitPlayer(True)
+        Dim Played = {Loaded.GetNextEvent(), Loaded.GetNextEvent(), Loaded.GetNextEvent()}
+        Assert.Equal({10.0, 20.0, 30.0}, Played.Select(Function(e) Util_EventsClass.GetEventStime(e)))
+        Assert.True(Loaded.DeleteEvent(Played(2)))
+        Assert.Equal(40.0, Util_EventsClass.GetEventStime(Loaded.GetNextEvent()))
+        Assert.IsType(Of ChEvent_Chord_Class)(Loaded.GetNextEvent())
+    End Sub
+
+    <Fact>
     Public Sub UnsavedChangesAreAskedAboutOnNew()
         CreateNewProject()
         RecordKeys(KeyQ)

@@ -73,4 +73,12 @@ Public Class MidiFileTests
         Dim Kicks = Tracks(2).Where(Function(e) e.Bytes(0) = &H99 AndAlso e.Bytes(1) = 36).Select(Function(e) e.Tick)
         Assert.Equal({0, 2 * Division, 4 * Division, 6 * Division}, Kicks)
     End Sub
+
+    <Fact>
+    Public Sub AHighPriorityEventSortsBeforeANormalOneAtTheSameTime()
+        Dim Normal As New MidiFileWritterClass.TrackWriterClass.TrackEventClass(3) With {.Stime = 1}
+        Dim High As New MidiFileWritterClass.TrackWriterClass.TrackEventClass(3) With {.Stime = 1, .HighPriority = True}
+        Assert.Equal(-1, High.CompareTo(Normal))
+        Assert.Equal(1, Normal.CompareTo(High))
+    End Sub
 End Class

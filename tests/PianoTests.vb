@@ -46,6 +46,18 @@ Public Class PianoTests
     End Sub
 
     <Fact>
+    Public Sub AChordKeepsPlayingUntilItsNotesAreMuted()
+        Dim Chord As New ChEvent_Chord_Class(True) With {.Notes = "Fmt01: 0.0: 60 , 0.0: 64", .Length = 1, .Volume = 100}
+        Dim Player As New ChordPlayerClass(Chord, Global_MidiOutputObj, 4) With {.wClock = New ClockClass}
+        Player.Init(0)
+        Assert.True(Player.PlayFunction())
+        Assert.False(Player.Done)
+        Player.wClock.SetTime(1)
+        Assert.False(Player.PlayFunction())
+        Assert.True(Player.Done)
+    End Sub
+
+    <Fact>
     Public Sub PercussionChannelListsDrumKitsAndSlidersSendVolumeAndPan()
         CreateNewProject()
         Assert.Equal(" 1: Acoustic Grand Piano", frmMainObj.BtnChannel1.Text)
