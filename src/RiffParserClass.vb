@@ -112,7 +112,7 @@ Public Class RiffParserClass
             ' and write.
             gh = GCHandle.Alloc(FileData, GCHandleType.Pinned)
             DataPtr = gh.AddrOfPinnedObject
-            FileLength = UBound(FileData)
+            FileLength = FileData.Length
 
             FileOpened = True
 
@@ -126,6 +126,7 @@ Public Class RiffParserClass
 
     Public Sub CloseFile()
         If ff <> -1 Then FileClose(ff)
+        If gh.IsAllocated Then gh.Free()
     End Sub
 
     Public Sub ParseFile()
@@ -232,7 +233,7 @@ Public Class RiffParserClass
         Dim ID As String = "1234"
         On Error GoTo OnErrorGoTo_1
         util_ReadFile_ToString(ID)
-        util_ReadFile_ToInt(DataSize)
+        If util_ReadFile_ToInt(DataSize) = False Then GoTo OnErrorGoTo_1
         If DataSize < 0 Then GoTo OnErrorGoTo_1
 
         Nc = AddNewChunk()

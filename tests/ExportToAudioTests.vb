@@ -39,6 +39,29 @@ Public Class ExportToAudioTests
     End Sub
 
     <Fact>
+    Public Sub LoudChordsClipInsteadOfWrappingAndANoSoundSynthTakesNotes()
+        Dim DLSFile As String = Path.Combine(Util_Class.GetAbsolutePath(MiniPiano.My.Settings.DllPath), "gm.dls")
+        Dim Synth As New DLS.DLS_Synth(16, DLS.DLS_Synth.SynthMode_ENUM.RenderInt16Array)
+        Dim DLSID As Integer = Synth.Open_DLSFile(DLSFile)
+        For Channel As Integer = 0 To 7
+            Synth.msgSetInstrument(Channel, Synth.GetInstrument_ID_byPatchN(0, 80, False))
+            Synth.msgNoteOn(Channel, 60, 127)
+        Next
+        Dim Buffer(4409 * 2 - 1) As Short
+        Synth.WriteToBuffer(Buffer, 4409)
+        Synth.Close_DLSFile(DLSID)
+        Assert.Equal(32767, Buffer.Max())
+        Assert.Equal(-32768, Buffer.Min())
+
+        Dim Silent As New DLS.DLS_Synth(16, DLS.DLS_Synth.SynthMode_ENUM.NoSound)
+        DLSID = Silent.Open_DLSFile(DLSFile)
+        Silent.msgSetInstrument(0, Silent.GetInstrument_ID_byPatchN(0, 0, False))
+        Silent.msgNoteOn(0, 60, 100)
+        Silent.msgChannelAllNotesOff(0)
+        Silent.Close_DLSFile(DLSID)
+    End Sub
+
+    <Fact>
     Public Sub AMissingDLSCollectionGivesFalse()
         Dim DataPath As String = MiniPiano.My.Settings.DllPath
         MiniPiano.My.Settings.DllPath = Path.Combine(Path.GetTempPath(), "no-such-folder")

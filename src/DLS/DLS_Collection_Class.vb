@@ -229,6 +229,8 @@ Public Class DLS_Collection_Class
             Next
         Next
 
+        ' The samples hold copies of their data, so the file buffer is released.
+        f.CloseFile()
         Return True
     End Function
  

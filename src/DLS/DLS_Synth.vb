@@ -166,6 +166,7 @@ Public Class DLS_Synth
                 List(IX).IsDrums = tmpInst.isDrums
                 List(IX).Name = tmpInst.Name
                 List(IX).DLS_MidiInstrumentN = tmpInst.MidiInstrumentN
+                List(IX).DLS_MidiBankN = tmpInst.MidiBank
                 '-
                 Dim loadedcol As DLS_Collection_Class = DLSCol(CStr(tmpInst.OwnerID))
                 List(IX).DLS_FileName = IO.Path.GetFileNameWithoutExtension(loadedcol.FilePath)
@@ -652,6 +653,8 @@ writesecelement:
                 ' Without a stream of its own, the channel writes straight into the shared
                 ' wBuffer, so all channels sum into the same array.
                 If pOutputToBassStream = False Then SecBuffer = wBuffer
+                ' No shared array and no caller buffer (NoSound mode): there is nothing to write to.
+                If SecBuffer Is Nothing And pRenderWriteMode = False Then Exit Sub
                 '-
                 If WriteMode = WriteMode_ENUM.PrimaryBuffer Then
                     ' Frames already written by secondary writes are subtracted, so the block
@@ -687,11 +690,11 @@ writesecelement:
                     SecBuffer = Buffer
                     pBufferStart = 0
                     If pOutputToBassStream Then
-                        Array.Clear(SecBuffer, 0, Buffer.GetUpperBound(0))
+                        Array.Clear(SecBuffer, 0, Buffer.Length)
                     End If
                 End If
-                '---Prerender 44 samples for less-CPU control to the other threads
-                If SamplesToWrite > 44 Then
+                ' Every frame the index or the block has advanced over is rendered, however few.
+                If SamplesToWrite > 0 Then
                     'GAME-OVER CPU Control...
                     For I As Integer = 0 To 127
                         If ActiveNotes(I).Active Then
@@ -884,16 +887,17 @@ writesecelement:
             wNoteN = NoteN
             wVelocity = Velocity
             '---
-            If wSampleOBJ Is Nothing Then
+            ' A sample loaded without its data (NoSound mode) has nothing to play either.
+            If wSampleOBJ Is Nothing OrElse wSampleOBJ.Data Is Nothing Then
                 pFinished = True
                 Exit Sub
             End If
             MonoSample = (wSampleOBJ.WaveFormat.wChannels = 1)
             LoopedSample = (wSampleUsageOBJ.cSampleLoops = 1)
             If MonoSample Then
-                ' For mono data the end stops one short of the last index, so the J + 1 read stays
+                ' For mono data the end stops two short of the last index, so the J + 1 read stays
                 ' inside the array.
-                TotalSamples = wSampleOBJ.Data.GetUpperBound(0) - 1
+                TotalSamples = wSampleOBJ.Data.GetUpperBound(0) - 2
             Else
                 TotalSamples = wSampleOBJ.Data.GetUpperBound(0) \ 2
             End If
@@ -935,12 +939,11 @@ writesecelement:
                     '-PAN GLOBAL
                     If .usSource = art1_Sources.CONN_SRC_NONE And .usControl = art1_Sources.CONN_SRC_NONE And .usDestination = art1_Destinations.CONN_DST_PAN Then
                         Dim PanVal As Double = .lScale / 655360
+                        ' A pan to the right lowers the left side, and a pan to the left the right side.
                         If PanVal > 0 Then
-                            AttenuationL_dB += AttenuationL_dB + (PanVal / 100 * 12)
-                            AttenuationR_dB += AttenuationR_dB
+                            AttenuationL_dB += (PanVal / 100 * 12)
                         ElseIf PanVal < 0 Then
-                            AttenuationL_dB += AttenuationL_dB
-                            AttenuationR_dB += AttenuationR_dB + (PanVal / 100 * 12)
+                            AttenuationR_dB -= (PanVal / 100 * 12)
                         End If
                     End If
                     'EG1 GLOBAL
@@ -1144,15 +1147,16 @@ LC1:
                 End If
                 '--------Hermite Interpolation
                 pd_NextSampleN = CurSampleN + (FreqRelation * pd_PlaybackRatio)
-                ' Assigning a Double to an Integer rounds to nearest, with ties to even. This
-                ' makes pd_decimalPart range from -0.5 to 0.5.
-                I = pd_PrevSampleN
-                J = CurSampleN
+                ' The four points around the position are consecutive: I is its whole part, J the
+                ' next sample, and pd_decimalPart runs from 0 to 1. At a loop starting at 0 the
+                ' point before I is the first sample.
+                I = Int(pd_PrevSampleN)
+                J = I + 1
                 '--
                 Dim yn, ynm1, yn1, yn2, c0, c1, c2 As Double
                 pd_decimalPart = pd_PrevSampleN - I
                 yn = wSampleData(I) : yn1 = wSampleData(J)
-                ynm1 = wSampleData(I - 1) : yn2 = wSampleData(J + 1)
+                ynm1 = wSampleData(Math.Max(I - 1, 0)) : yn2 = wSampleData(J + 1)
                 '-
                 c0 = yn
                 c1 = 0.5 * (yn1 - ynm1)
@@ -1167,8 +1171,8 @@ LC1:
                 pd_cWrittenSamples += 1
                 WrittenSamplesN += 1
                 '-
-                Buffer(pd_tmpint) = (pd_tmpvalL + (pd_SampleValueL * pd_cur_AttenuationFactorL)) Mod 32767
-                Buffer(pd_tmpint + 1) = (pd_tmpvalR + (pd_SampleValueR * pd_cur_AttenuationFactorR)) Mod 32767
+                Buffer(pd_tmpint) = Util_CShort(pd_tmpvalL + (pd_SampleValueL * pd_cur_AttenuationFactorL))
+                Buffer(pd_tmpint + 1) = Util_CShort(pd_tmpvalR + (pd_SampleValueR * pd_cur_AttenuationFactorR))
                 '--Next Sample N
                 pd_PrevSampleN = CurSampleN
                 CurSampleN = pd_NextSampleN
@@ -1282,8 +1286,8 @@ LC1:
                 pd_cWrittenSamples += 1
                 WrittenSamplesN += 1
                 '-
-                Buffer(pd_tmpint) = (pd_tmpvalL + (pd_SampleValueL * pd_cur_AttenuationFactorL)) Mod 32767
-                Buffer(pd_tmpint + 1) = (pd_tmpvalR + (pd_SampleValueR * pd_cur_AttenuationFactorR)) Mod 32767
+                Buffer(pd_tmpint) = Util_CShort(pd_tmpvalL + (pd_SampleValueL * pd_cur_AttenuationFactorL))
+                Buffer(pd_tmpint + 1) = Util_CShort(pd_tmpvalR + (pd_SampleValueR * pd_cur_AttenuationFactorR))
                 '--Next Sample N
                 pd_PrevSampleN = CurSampleN
                 CurSampleN = pd_NextSampleN
