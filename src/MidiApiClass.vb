@@ -123,7 +123,9 @@ Public Class MidiApiClass
             insBufAddress = Marshal.AllocHGlobal(100)
             ' Only the 16 GUID bytes are copied into the buffer.
             Marshal.Copy(OutputDeviceInfo(deviceI).GUID, 0, insBufAddress, 16)
-            If dllActivateDevice(insBufAddress) = 0 Then
+            Dim Activated As Integer = dllActivateDevice(insBufAddress)
+            Marshal.FreeHGlobal(insBufAddress)
+            If Activated = 0 Then
                 ' A refused activation leaves no active device, not the one that was active
                 ' before.
                 CurActivatedDevice = -1
@@ -131,11 +133,9 @@ Public Class MidiApiClass
             End If
             Dim c_i As Integer
             For c_i = 0 To 15
-                ' Every channel starts at wMasterVolume * 1.27, which maps the 0-100 master range
-                ' onto the 0-127 MIDI range: 100 gives 127, and 50 gives CInt(63.5) = 64.
-                ' SetChannelVolume then scales that value by the master volume once more, so at
-                ' master 50 the value sent is CInt(64 * 0.5) = 32.
-                SetChannelVolume(c_i, CInt(wMasterVolume * 1.27))
+                ' Every channel starts at full volume, 127. SetChannelVolume scales the value sent
+                ' by the master volume, so at master 50 the value sent is CInt(127 * 0.5) = 64.
+                SetChannelVolume(c_i, 127)
             Next
             CurActivatedDevice = deviceI
             Return True
@@ -178,8 +178,9 @@ Public Class MidiApiClass
         ' The DLL fills the buffer and returns how many device records it wrote.
         total_dev_n = dllGetDeviceInfo(mem1) 'Retrieve buffer information
         'We dimension the struct after retrieving
-        ReDim OutputDeviceInfo(0 To total_dev_n)
+        ReDim OutputDeviceInfo(0 To total_dev_n - 1)
         Marshal.Copy(mem1, buf1, 0, 10000)
+        Marshal.FreeHGlobal(mem1)
         '******* decode the buffer
         Dim devName As String
         Dim c_i As Integer

@@ -155,6 +155,8 @@ Public Class PianoLayoutControl
 		Else
 			e.Graphics.DrawRectangle(Pens.Black, 0, 0, ClientSize.Width - 1, ClientSize.Height - 1)
 		End If
+		Mybrush1.Dispose()
+		Mybrush2.Dispose()
 	End Sub
 	
 	''' <summary>

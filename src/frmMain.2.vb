@@ -91,6 +91,8 @@ Partial Public Class frmMain
         BigButtonPen = New System.Drawing.Pen(System.Drawing.Color.FromArgb(255, col.R + 40, col.G + 40, col.B + 30))
 
         e.Graphics.DrawRectangle(BigButtonPen, PanelBigButtons.Left + 1, PanelBigButtons.Top + 1, PanelBigButtons.ClientRectangle.Width - 1, PanelBigButtons.ClientRectangle.Height - 1)
+        MainMenuStrip_BorderPen.Dispose()
+        BigButtonPen.Dispose()
 
     End Sub
 
@@ -112,6 +114,7 @@ Partial Public Class frmMain
         ' DrawRectangle covers width + 1 pixels, so the -1 keeps the border inside the client
         ' area.
         e.Graphics.DrawRectangle(BorderPen, 0, 0, p.ClientRectangle.Width - 1, p.ClientRectangle.Height - 1)
+        BorderPen.Dispose()
 
 
     End Sub
@@ -499,7 +502,10 @@ Partial Public Class frmMain
         Dim CtrlSender As Label = CType(sender, Label)
 
         Dim P As Point
-        Dim WraphMeasurement As SizeF = CtrlSender.CreateGraphics.MeasureString(CtrlSender.Text, CtrlSender.Font)
+        Dim WraphMeasurement As SizeF
+        Using G As Graphics = CtrlSender.CreateGraphics
+            WraphMeasurement = G.MeasureString(CtrlSender.Text, CtrlSender.Font)
+        End Using
         ' The menu opens at the right end of the centred text. A 100-pixel-wide control with
         ' 40-pixel text gives X = 70.
         P.X = CInt(CtrlSender.Width / 2 + WraphMeasurement.Width / 2)
@@ -577,7 +583,10 @@ Partial Public Class frmMain
         Dim CtrlSender As Button = CType(sender, Button)
 
         Dim P As Point
-        Dim WraphMeasurement As SizeF = CtrlSender.CreateGraphics.MeasureString(CtrlSender.Text, CtrlSender.Font)
+        Dim WraphMeasurement As SizeF
+        Using G As Graphics = CtrlSender.CreateGraphics
+            WraphMeasurement = G.MeasureString(CtrlSender.Text, CtrlSender.Font)
+        End Using
         P.X = CInt(CtrlSender.Width / 2 + WraphMeasurement.Width / 2)
         P.Y = 0
 

@@ -206,8 +206,9 @@ Partial Public Class frmMain
         Dim wRes As String
         wRes = InputBox("Please insert the new tempo", "Change tempo", ActiveProject.BPM)
 
-        ' InputBox returns an empty string on Cancel, which leaves the tempo unchanged.
-        If wRes <> "" Then
+        ' InputBox returns an empty string on Cancel, which, like any text that is not a number,
+        ' leaves the tempo unchanged.
+        If IsNumeric(wRes) Then
             ActiveProject.BPM = CSng(wRes)
         End If
     End Sub
@@ -458,6 +459,8 @@ Partial Public Class frmMain
         With Me.PanelPianoLayout
             e.Graphics.DrawRectangle(wPen, 0, 0, .Width - 1, .Height - 1)
         End With
+        wBrush.Dispose()
+        wPen.Dispose()
 
     End Sub
 

@@ -6,9 +6,9 @@ Module winMM
         <VBFixedString(60), System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=60)> Public stuff() As Char
     End Structure
 
-    Private Declare Function midiOutClose Lib "winmm.dll" (ByVal hMidiOut As Integer) As Integer
-    Private Declare Function midiOutOpen Lib "winmm.dll" (ByRef lphMidiOut As Integer, ByVal uDeviceID As Integer, ByVal dwCallback As Integer, ByVal dwInstance As Integer, ByVal dwFlags As Integer) As Integer
-    Private Declare Function midiOutShortMsg Lib "winmm.dll" (ByVal hMidiOut As Integer, ByVal dwMsg As Integer) As Integer
+    Private Declare Function midiOutClose Lib "winmm.dll" (ByVal hMidiOut As IntPtr) As Integer
+    Private Declare Function midiOutOpen Lib "winmm.dll" (ByRef lphMidiOut As IntPtr, ByVal uDeviceID As Integer, ByVal dwCallback As Integer, ByVal dwInstance As Integer, ByVal dwFlags As Integer) As Integer
+    Private Declare Function midiOutShortMsg Lib "winmm.dll" (ByVal hMidiOut As IntPtr, ByVal dwMsg As Integer) As Integer
 
     Private Declare Function midiOutGetNumDevs Lib "winmm.dll" () As Integer
     Private Declare Function midiOutSetVolume Lib "winmm.dll" (ByVal uDeviceID As Integer, ByVal vol As Integer) As Integer
@@ -17,13 +17,13 @@ Module winMM
     Private MidiEventOut As Integer
     Private MidiNoteOut As Integer
     Private MidiVelOut As Integer
-    Private hMidiOut As Integer
+    Private hMidiOut As IntPtr
 
     ''' <summary>
     ''' Every message send and MidiCloseDevice use this handle, so a device must be opened
     ''' first.
     ''' </summary>
-    Public hMidiOutCopy As Integer
+    Public hMidiOutCopy As IntPtr
     ''' <summary>
     ''' -1000 means no device is open; MidiOpenDevice checks it before closing a device.
     ''' </summary>

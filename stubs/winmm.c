@@ -1,5 +1,7 @@
 /* Stand-in for winmm.dll's midiOut functions (compatibility mode): two output devices and the
-   mapper (device -1); prints every short message it is sent instead of playing it. */
+   mapper (device -1); prints every short message it is sent instead of playing it. Handles are
+   pointer-sized, as HMIDIOUT is. */
+#include <stdint.h>
 #include <string.h>
 #include "midilog.h"
 
@@ -22,7 +24,7 @@ int midiOutGetDevCapsA(int id, unsigned char *caps, int size)
     return 0;
 }
 
-int midiOutOpen(int *handle, int id, int callback, int instance, int flags)
+int midiOutOpen(intptr_t *handle, int id, int callback, int instance, int flags)
 {
     if (!valid(id)) return 2;
     opened = id;
@@ -31,14 +33,14 @@ int midiOutOpen(int *handle, int id, int callback, int instance, int flags)
     return 0;
 }
 
-int midiOutShortMsg(int handle, int message)
+int midiOutShortMsg(intptr_t handle, int message)
 {
     if (handle - HANDLE_BASE != opened) return 5; /* MMSYSERR_INVALHANDLE */
     midilog("winmm", names[opened + 1], message & 0xFF, (message >> 8) & 0xFF, (message >> 16) & 0xFF);
     return 0;
 }
 
-int midiOutClose(int handle)
+int midiOutClose(intptr_t handle)
 {
     if (handle - HANDLE_BASE != opened) return 5;
     opened = -2;

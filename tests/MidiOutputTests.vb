@@ -2,8 +2,9 @@
 Public Class MidiOutputTests
     <Fact>
     Public Sub DevicesAreListedAndActivatedByNameWithTheSynthesizerAsFallback()
-        Assert.Equal({"Microsoft Synthesizer", "Stand-in MIDI Port 2", Nothing}, Global_MidiOutputObj.OutputDeviceInfo.Select(Function(d) d.Description))
+        Assert.Equal({"Microsoft Synthesizer", "Stand-in MIDI Port 2"}, Global_MidiOutputObj.OutputDeviceInfo.Select(Function(d) d.Description))
         Try
+            Assert.False(Global_MidiOutputObj.ActivateDevice(2))
             Assert.True(Global_MidiOutputObj.ActivateDeviceByName(" stand-in midi port 2 "))
             Assert.Equal(1, Global_MidiOutputObj.ActivatedDevice)
             Assert.True(Global_MidiOutputObj.ActivateDeviceByName("No such device"))
@@ -55,6 +56,7 @@ Public Class MidiOutputTests
     <Fact>
     Public Sub ChosenDeviceIsActivatedAndKeptInTheSettingsFile()
         Dim Config As New frmConfig
+        Dim ConfigFile As String = Util_Class.GetAbsolutePath(MiniPiano.My.Settings.IniPath)
         Config.Show()
         Try
             Assert.Equal({"Microsoft Synthesizer", "Stand-in MIDI Port 2"}, Config.ListDevices.Items.Cast(Of String))
@@ -68,7 +70,12 @@ Public Class MidiOutputTests
             Assert.True(NextStart.LoadSettings())
             Assert.Equal("Stand-in MIDI Port 2", NextStart.MidiOutputDeviceNAME)
             Assert.True(NextStart.MidiCompatibilityMode)
+
+            File.WriteAllText(ConfigFile, File.ReadAllText(ConfigFile).Substring(0, 60))
+            AppFixture.AnswerDialog(DialogResult.OK)
+            Assert.False(New AppClass.AppSettingsClass().LoadSettings())
         Finally
+            File.Delete(ConfigFile)
             Config.Close()
             App.Settings = New AppClass.AppSettingsClass
             Global_MidiOutputObj.ActivateDevice(0)

@@ -89,6 +89,9 @@ Public Class TransportTests
         Assert.Equal(248, ActiveProject.BPM)
         Assert.Equal("248", frmMainObj.LabelTempo.Text)
         Assert.Equal(248, ActiveProject.Clock.BPM)
+        AppFixture.AnswerDialog(DialogResult.OK, "fast")
+        GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmMainObj.LabelTempo, {EventArgs.Empty})
+        Assert.Equal(248, ActiveProject.BPM)
         ActiveProject.BPM = 10
         Assert.Equal(32, ActiveProject.BPM)
     End Sub
