@@ -79,7 +79,7 @@ Public Class ClockClass
         End Get
     End Property
 
-    Public Function Util_SecsToBPM(ByVal Secs As Double) As Double
+    Public Function Util_SecsToBeats(ByVal Secs As Double) As Double
         ' Converts seconds to beats. Example: 3 s at 120 BPM gives 6.
         Return Secs * beatsPerSecond
     End Function

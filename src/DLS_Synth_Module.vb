@@ -7,27 +7,27 @@ Module DLS_Synth_Module
     ''' </summary>
     Public Sub TestWrite16(wSize As Integer)
 
-        Dim asd(wSize) As Int16, t As Integer
-        t = Environment.TickCount
+        Dim Values(wSize) As Int16, StartTick As Integer
+        StartTick = Environment.TickCount
 
         For d As Integer = 0 To wSize
-            asd(d) = CDbl(Rnd() * 20000)
+            Values(d) = CDbl(Rnd() * 20000)
         Next
 
-        Dim tt As Integer = Environment.TickCount - t
+        Dim ElapsedMS As Integer = Environment.TickCount - StartTick
 
     End Sub
 
     Public Sub TestWrite32(wSize As Integer)
 
-        Dim asd(wSize) As Int32, t As Integer
-        t = Environment.TickCount
+        Dim Values(wSize) As Int32, StartTick As Integer
+        StartTick = Environment.TickCount
 
         For d As Integer = 0 To wSize
-            asd(d) = CDbl(Rnd() * 20000)
+            Values(d) = CDbl(Rnd() * 20000)
         Next
 
-        Dim tt As Integer = Environment.TickCount - t
+        Dim ElapsedMS As Integer = Environment.TickCount - StartTick
 
     End Sub
 

@@ -92,16 +92,16 @@ Public Class KeyboardInput_PlayerClass
 
                 Dim _EventObj As ChEvent_Chord_Class = EventObj
 
-                Dim ChoordPlayerObj = New ChordPlayerClass(_EventObj, Midi, MidiChannelN)
+                Dim ChordPlayerObj = New ChordPlayerClass(_EventObj, Midi, MidiChannelN)
 
                 ' Sets a very long length so the chord player does not end the chord on its own
                 ' while the key is held; EndEvent stops it on release.
                 _EventObj.Length = 1000000
-                ChoordPlayerObj.wClock = wClock
-                ChoordPlayerObj.Init(-1)
-                ChoordPlayerObj.Start()
+                ChordPlayerObj.wClock = wClock
+                ChordPlayerObj.Init(-1)
+                ChordPlayerObj.Start()
 
-                KeyEvents(KeyN).ChordPlayerObj = ChoordPlayerObj
+                KeyEvents(KeyN).ChordPlayerObj = ChordPlayerObj
                 KeyEvents(KeyN).EventType = Util_EventsClass.EventTypeEnum.Chord
 
                 ' Advances every active chord, including the one just started.

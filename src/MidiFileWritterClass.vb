@@ -249,15 +249,15 @@ Public Class MidiFileWritterClass
 			Dim e As New TrackEventClass(6)
 			' The value is in microseconds per quarter note. For example, 120 BPM gives 500000,
 			' written as the three bytes 07 A1 20.
-			Dim Tempo_ms As Integer = CInt(60000000 / TempoBPM)
+			Dim Tempo_us As Integer = CInt(60000000 / TempoBPM)
 			e.Stime = Stime
 			e.HighPriority = HighPriority
 			e.DataBytes(0) = &HFF
 			e.DataBytes(1) = &H51
 			e.DataBytes(2) = &H3
-			e.DataBytes(3) = util_Getbyte_from_Int(Tempo_ms, 3)
-			e.DataBytes(4) = util_Getbyte_from_Int(Tempo_ms, 2)
-			e.DataBytes(5) = util_Getbyte_from_Int(Tempo_ms, 1)
+			e.DataBytes(3) = util_Getbyte_from_Int(Tempo_us, 3)
+			e.DataBytes(4) = util_Getbyte_from_Int(Tempo_us, 2)
+			e.DataBytes(5) = util_Getbyte_from_Int(Tempo_us, 1)
 			EventList.Add(e)
 			SizeCounter += 10
 		End Sub
@@ -346,7 +346,7 @@ Public Class MidiFileWritterClass
 		''' DataBytes are the status or meta bytes written after the event's delta time.
 		''' </summary>
 		Public Class TrackEventClass : Implements IComparable
-			Public Stime As Double   'Event time in seconds
+			Public Stime As Double   'Event time in beats (quarter notes)
 			Public HighPriority As Boolean   'If simultaneous events exist, the HighPriority events go first.
 			Public DataBytes() As Byte
 			Public Sub New(ByVal DataBytesN As Integer)

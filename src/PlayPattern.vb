@@ -186,7 +186,7 @@ Public Class DPatternPlayerClass
         If wIsPlaying = True Then
             ' Zero means no pattern is loaded and would divide by zero below.
             If wBeatsPerBar <> 0 Then
-                Dim HitToleranceBPM As Double = wClock.Util_SecsToBPM(HitToleranceSecs)
+                Dim HitToleranceBeats As Double = wClock.Util_SecsToBeats(HitToleranceSecs)
 
                 ' Time since StartTime, in beats. With 4 beats per bar, 9.5 gives Bar 2 and ObjT
                 ' 1.5.
@@ -219,7 +219,7 @@ Public Class DPatternPlayerClass
                         PrevHitID = i
                         PrevHitBar = Bar
 
-                        If ObjT - oHitEv.MidiBeatN < HitToleranceBPM Then
+                        If ObjT - oHitEv.MidiBeatN < HitToleranceBeats Then
                             ' Channel 9 is MIDI channel 10, the General MIDI percussion channel,
                             ' where SoundN picks the drum.
                             Midi.NoteOn(9, oHitEv.SoundN, oHitEv.Volume)

@@ -52,8 +52,8 @@ Public Class RiffParserClass
     End Structure
 
 
-    Private ff As Integer = -1
-    Private ReadDataPostion As Long = 1
+    Private FileNumber As Integer = -1
+    Private ReadDataPosition As Long = 1
 
 #Region "File Data"
     Private FileData() As Byte
@@ -125,7 +125,7 @@ Public Class RiffParserClass
     End Function
 
     Public Sub CloseFile()
-        If ff <> -1 Then FileClose(ff)
+        If FileNumber <> -1 Then FileClose(FileNumber)
         If gh.IsAllocated Then gh.Free()
     End Sub
 
@@ -231,10 +231,10 @@ Public Class RiffParserClass
         Dim DataSize As Integer
         Dim Nc As Integer
         Dim ID As String = "1234"
-        On Error GoTo OnErrorGoTo_1
+        On Error GoTo ReadFailed
         util_ReadFile_ToString(ID)
-        If util_ReadFile_ToInt(DataSize) = False Then GoTo OnErrorGoTo_1
-        If DataSize < 0 Then GoTo OnErrorGoTo_1
+        If util_ReadFile_ToInt(DataSize) = False Then GoTo ReadFailed
+        If DataSize < 0 Then GoTo ReadFailed
 
         Nc = AddNewChunk()
 
@@ -248,7 +248,7 @@ Public Class RiffParserClass
 
         Return Nc
 
-OnErrorGoTo_1:
+ReadFailed:
         Return -1
     End Function
 
@@ -387,7 +387,7 @@ OnErrorGoTo_1:
     ''' </summary>
     Public Function ReadData_SetPosition(ByVal ChunkI As Integer, Optional ByVal Offset As Integer = 0) As Boolean
         If ValidChunk(ChunkI) Then
-            ReadDataPostion = ChunkList(ChunkI).Data_FilePos + Offset
+            ReadDataPosition = ChunkList(ChunkI).Data_FilePos + Offset
             Return True
         Else
             Return False
@@ -396,9 +396,9 @@ OnErrorGoTo_1:
 
     Public Function ReadData_Int32(ByRef Value As Integer) As Boolean
         Try
-            If Not InFileData(ReadDataPostion, 4) Then Return False
-            Value = Marshal.ReadInt32(New IntPtr(DataPtr.ToInt64 + ReadDataPostion), 0)
-            ReadDataPostion += Marshal.SizeOf(Value)
+            If Not InFileData(ReadDataPosition, 4) Then Return False
+            Value = Marshal.ReadInt32(New IntPtr(DataPtr.ToInt64 + ReadDataPosition), 0)
+            ReadDataPosition += Marshal.SizeOf(Value)
             Return True
         Catch ex As Exception
             Return False
@@ -407,9 +407,9 @@ OnErrorGoTo_1:
 
     Public Function ReadData_Structure(ByVal structureType As System.Type) As Object
         Try
-            If Not InFileData(ReadDataPostion, Marshal.SizeOf(structureType)) Then Return Nothing
-            Dim p As IntPtr = New IntPtr(DataPtr.ToInt64 + ReadDataPostion)
-            ReadDataPostion += Marshal.SizeOf(structureType)
+            If Not InFileData(ReadDataPosition, Marshal.SizeOf(structureType)) Then Return Nothing
+            Dim p As IntPtr = New IntPtr(DataPtr.ToInt64 + ReadDataPosition)
+            ReadDataPosition += Marshal.SizeOf(structureType)
             ReadData_Structure = Marshal.PtrToStructure(p, structureType)
         Catch ex As Exception
             Return Nothing
@@ -423,12 +423,12 @@ OnErrorGoTo_1:
     Public Function ReadData_Int32Array(ByRef wArray() As Integer, Optional ByVal CopySize As Integer = -1) As Boolean
         Try
             Dim p As IntPtr
-            p = New IntPtr(DataPtr.ToInt64 + ReadDataPostion)
+            p = New IntPtr(DataPtr.ToInt64 + ReadDataPosition)
             If CopySize = -1 Then CopySize = UBound(wArray) + 1
-            If Not InFileData(ReadDataPostion, CLng(CopySize) * 4) Then Return False
+            If Not InFileData(ReadDataPosition, CLng(CopySize) * 4) Then Return False
 
             Marshal.Copy(p, wArray, 0, CopySize)
-            ReadDataPostion += CopySize * 4
+            ReadDataPosition += CopySize * 4
 
             Return True
         Catch ex As Exception
@@ -438,9 +438,9 @@ OnErrorGoTo_1:
 
     Public Function ReadData_Int16(ByRef Value As Int16) As Boolean
         Try
-            If Not InFileData(ReadDataPostion, 2) Then Return False
-            Value = Marshal.ReadInt16(New IntPtr(DataPtr.ToInt64 + ReadDataPostion), 0)
-            ReadDataPostion += Marshal.SizeOf(Value)
+            If Not InFileData(ReadDataPosition, 2) Then Return False
+            Value = Marshal.ReadInt16(New IntPtr(DataPtr.ToInt64 + ReadDataPosition), 0)
+            ReadDataPosition += Marshal.SizeOf(Value)
             Return True
         Catch ex As Exception
             Return False

@@ -502,13 +502,13 @@ Partial Public Class frmMain
         Dim CtrlSender As Label = CType(sender, Label)
 
         Dim P As Point
-        Dim WraphMeasurement As SizeF
+        Dim TextSize As SizeF
         Using G As Graphics = CtrlSender.CreateGraphics
-            WraphMeasurement = G.MeasureString(CtrlSender.Text, CtrlSender.Font)
+            TextSize = G.MeasureString(CtrlSender.Text, CtrlSender.Font)
         End Using
         ' The menu opens at the right end of the centred text. A 100-pixel-wide control with
         ' 40-pixel text gives X = 70.
-        P.X = CInt(CtrlSender.Width / 2 + WraphMeasurement.Width / 2)
+        P.X = CInt(CtrlSender.Width / 2 + TextSize.Width / 2)
         P.Y = 0
 
         Dim w As New Util_TagSplitter(CtrlSender.Tag, ":", -1)
@@ -583,11 +583,11 @@ Partial Public Class frmMain
         Dim CtrlSender As Button = CType(sender, Button)
 
         Dim P As Point
-        Dim WraphMeasurement As SizeF
+        Dim TextSize As SizeF
         Using G As Graphics = CtrlSender.CreateGraphics
-            WraphMeasurement = G.MeasureString(CtrlSender.Text, CtrlSender.Font)
+            TextSize = G.MeasureString(CtrlSender.Text, CtrlSender.Font)
         End Using
-        P.X = CInt(CtrlSender.Width / 2 + WraphMeasurement.Width / 2)
+        P.X = CInt(CtrlSender.Width / 2 + TextSize.Width / 2)
         P.Y = 0
 
         Dim w As New Util_TagSplitter(CtrlSender.Tag, ":", -1)
@@ -667,13 +667,13 @@ Partial Public Class frmMain
 
     Private Sub BtnBack_Click(sender As System.Object, e As System.EventArgs) Handles BtnBack.Click
         ' Five seconds is converted to clock units before seeking.
-        ActiveProject.Seek(ActiveProject.Clock.CurTime - ActiveProject.Clock.Util_SecsToBPM(5))
+        ActiveProject.Seek(ActiveProject.Clock.CurTime - ActiveProject.Clock.Util_SecsToBeats(5))
         UpdateTimeDisplay()
 
     End Sub
 
     Private Sub BtnForward_Click(sender As System.Object, e As System.EventArgs) Handles BtnForward.Click
-        ActiveProject.Seek(ActiveProject.Clock.CurTime + ActiveProject.Clock.Util_SecsToBPM(5))
+        ActiveProject.Seek(ActiveProject.Clock.CurTime + ActiveProject.Clock.Util_SecsToBeats(5))
         UpdateTimeDisplay()
     End Sub
 

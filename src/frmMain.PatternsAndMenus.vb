@@ -61,14 +61,14 @@ Partial Public Class frmMain
 
                 ' Cleared here and set again only by the CloseButton_CLICKED handler, so after
                 ' Close() it tells whether the editor let its file go.
-                Flag1 = False
+                DPatternClosed = False
 
                 ' attempt to close the previous file ...
                 DPatternEditorControl1.Close()
 
                 ' The new pattern loads only when the close went through; otherwise the list is
                 ' put back on the last accepted entry.
-                If Flag1 Then
+                If DPatternClosed Then
                     ' load the file
                     DPatternEditorControl1.LoadFromFile(f)
 
@@ -86,14 +86,13 @@ Partial Public Class frmMain
                     ' The skip flag stops the reverting assignment from re-entering this handler
                     ' and trying the close again.
                     ListBox2_Skip_SelectedIndexChanged = True
-                    ListBox2.SelectedItem = pVar1
+                    ListBox2.SelectedItem = LastDPatternSelection
                     ListBox2_Skip_SelectedIndexChanged = False
                 End If
 
 
-                ' pVar1 remembers the last accepted selection; after a revert it is set to the
-                ' item it already held.
-                pVar1 = ListBox2.SelectedItem
+                ' After a revert this sets the selection to the item it already held.
+                LastDPatternSelection = ListBox2.SelectedItem
 
             End If
         End If
@@ -102,7 +101,7 @@ Partial Public Class frmMain
 
     Private Sub DPatternEditorControl1_CloseButton_CLICKED() Handles DPatternEditorControl1.CloseButton_CLICKED
         ' allow changes
-        Flag1 = True
+        DPatternClosed = True
     End Sub
 
     Private Sub DPatternEditorControl1_FileChanged_Event() Handles DPatternEditorControl1.FileChanged_Event

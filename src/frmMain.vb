@@ -9,8 +9,8 @@ Partial Public Class frmMain
     Dim BuyDialogShown As Boolean = False
     Public WithEvents KeyInputObj As KeyboardInputClass
     Private WithEvents project As ProjectClass
-    Dim Flag1 As Boolean
-    Dim pVar1 As Object
+    Dim DPatternClosed As Boolean
+    Dim LastDPatternSelection As Object
 
     Dim wSharewareDialog As frmSharewareDialog
     Dim isPlaying As Boolean
@@ -90,7 +90,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim CommanLineFileName As String
+        Dim CommandLineFileName As String
         ' This runs once per form instance, so the form loses 20 pixels from its designer height
         ' each time it is created.
         Me.Height = Me.Height - 20 'ExtraHeight
@@ -117,15 +117,15 @@ Partial Public Class frmMain
         CreateNewProject()
 
         ' Load a project if the file name has been passed as command line argument from Windows
-        CommanLineFileName = ""
+        CommandLineFileName = ""
         ' Only the first command-line argument is taken as the project file. Any later arguments
         ' are read but ignored.
         For Each iCommandLineArg As String In My.Application.CommandLineArgs
-            If CommanLineFileName = "" Then CommanLineFileName = iCommandLineArg
+            If CommandLineFileName = "" Then CommandLineFileName = iCommandLineArg
         Next
         ' With no argument, or with a path that does not exist, nothing is loaded and the new
         ' project from CreateNewProject stays open without any message.
-        If FileIO.FileSystem.FileExists(CommanLineFileName) Then LoadProject(CommanLineFileName)
+        If FileIO.FileSystem.FileExists(CommandLineFileName) Then LoadProject(CommandLineFileName)
     End Sub
 
 End Class

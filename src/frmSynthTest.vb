@@ -1,7 +1,7 @@
 Imports MiniPiano.DLS
 Class frmSynthTest
 
-    Dim s As DLS.DLS_Synth
+    Dim Synth As DLS.DLS_Synth
 
 
     Private Sub BtnTestSpeed_Click(sender As Object, e As EventArgs) Handles btnTestSpeed.Click
@@ -17,26 +17,26 @@ Class frmSynthTest
         ' afterwards.
         Threading.Thread.CurrentThread.Priority = Threading.ThreadPriority.AboveNormal
 
-        If s IsNot Nothing Then
-            s.StopSynth()
+        If Synth IsNot Nothing Then
+            Synth.StopSynth()
         End If
 
-        s = New DLS.DLS_Synth(16, DLS.DLS_Synth.SynthMode_ENUM.RenderInt16Array)
-        s.Open_DLSFile("C:\Windows\System32\drivers\gm.dls")
+        Synth = New DLS.DLS_Synth(16, DLS.DLS_Synth.SynthMode_ENUM.RenderInt16Array)
+        Synth.Open_DLSFile("C:\Windows\System32\drivers\gm.dls")
 
         For k As Integer = 0 To 15
 
             ' Index 9 is General MIDI channel 10, the percussion channel, so it is left without a
             ' melodic patch.
             If k <> 9 Then
-                s.msgSetInstrument(k, s.GetInstrument_ID_byPatchN(0, 26 + k, False, "", False))
+                Synth.msgSetInstrument(k, Synth.GetInstrument_ID_byPatchN(0, 26 + k, False, "", False))
 
                 For z = 0 To 2
                     ' Odd channels play an octave higher: k = 1 gives notes 60, 64, 67 instead of
                     ' 48, 52, 55.
-                    s.msgNoteOn(k, 48 + (k Mod 2) * 12, 120)
-                    s.msgNoteOn(k, 52 + (k Mod 2) * 12, 110)
-                    s.msgNoteOn(k, 55 + (k Mod 2) * 12, 100)
+                    Synth.msgNoteOn(k, 48 + (k Mod 2) * 12, 120)
+                    Synth.msgNoteOn(k, 52 + (k Mod 2) * 12, 110)
+                    Synth.msgNoteOn(k, 55 + (k Mod 2) * 12, 100)
                 Next
 
             End If
@@ -50,7 +50,7 @@ Class frmSynthTest
 
         For rr As Integer = 0 To 14
 
-            s.WriteToBuffer(pcmData, 3150)
+            Synth.WriteToBuffer(pcmData, 3150)
         Next
         sw.Stop()
 
@@ -62,6 +62,6 @@ Class frmSynthTest
 
 
     Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        If s IsNot Nothing Then s.StopSynth()
+        If Synth IsNot Nothing Then Synth.StopSynth()
     End Sub
 End Class

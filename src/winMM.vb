@@ -3,7 +3,7 @@ Module winMM
         Public wMid As Short
         Public wPid As Short
         Public version As Integer
-        <VBFixedString(60), System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=60)> Public stuff() As Char
+        <VBFixedString(60), System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=60)> Public szPname() As Char
     End Structure
 
     Private Declare Function midiOutClose Lib "winmm.dll" (ByVal hMidiOut As IntPtr) As Integer
@@ -169,7 +169,7 @@ Module winMM
     ''' </summary>
     Public Sub MidiGetDevices()
 
-        Dim stuffDevName1 As String
+        Dim DeviceName As String
 
         Dim mout As midioutcaps
         Dim mit As Integer
@@ -184,11 +184,11 @@ Module winMM
         For mit = -1 To MidiDeviceNum - 1
             s = midiOutGetDevCaps(mit, mout, 60)
 
-            stuffDevName1 = New String(mout.stuff)
+            DeviceName = New String(mout.szPname)
 
             ' Trimming spaces leaves any trailing nulls, hence the cut at the first Chr(0)
             ' below.
-            MidiDeviceName(mit + 1) = (LTrim(RTrim(stuffDevName1)))
+            MidiDeviceName(mit + 1) = (LTrim(RTrim(DeviceName)))
             ' elimina i caratteri null
             s = (InStr(MidiDeviceName(mit + 1), Chr(0)))
             If s > 0 Then

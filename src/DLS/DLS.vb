@@ -50,17 +50,17 @@ Namespace DLS
 
 		Sub New(ByVal Parent As RiffParserClass, wI As Integer)
 
-			Dim xxx As Int32
+			Dim HeaderSize As Int32
 
 			'--
 			Parent.ReadData_SetPosition(wI, Nothing)
 			' This first value is used below as the offset of the first connection block within
 			' the chunk; negative values count as 0 in the bound.
-			Parent.ReadData_Int32(xxx)
+			Parent.ReadData_Int32(HeaderSize)
 			Parent.ReadData_Int32(Me.cConnectionBlocks)
 
 			'--
-			Dim maxBlocks As Long = (CLng(Parent(wI).DataSize) - Math.Max(0, xxx)) \ Marshal.SizeOf(GetType(Art1_ConnectionBlock_Struct))
+			Dim maxBlocks As Long = (CLng(Parent(wI).DataSize) - Math.Max(0, HeaderSize)) \ Marshal.SizeOf(GetType(Art1_ConnectionBlock_Struct))
 			' Limits the count to what fits in the chunk after that offset, so a corrupt header
 			' cannot cause over-long allocation or reads past the chunk.
 			If Me.cConnectionBlocks < 0 OrElse Me.cConnectionBlocks > maxBlocks Then Me.cConnectionBlocks = CInt(Math.Max(0L, maxBlocks))
@@ -69,7 +69,7 @@ Namespace DLS
 			ReDim Me.Connections(0 + Me.cConnectionBlocks)
 
 			'--
-			Parent.ReadData_SetPosition(wI, xxx)
+			Parent.ReadData_SetPosition(wI, HeaderSize)
 
 			'--
 			For c As Integer = 1 To Me.cConnectionBlocks
