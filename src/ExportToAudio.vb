@@ -66,8 +66,8 @@ Public Class ExportToAudio
         Dim ChannelN As Integer = wEvent.MidiChannel
         Select Case wEvent.EventType
             Case MidiEvent.MidiEvent_Type.Controller
-                If wEvent.Data(1) = 7 Then Synth.msgSetChannelVolume(ChannelN, wEvent.Data(2))
-                If wEvent.Data(1) = 10 Then Synth.msgSetChannelPan(ChannelN, wEvent.Data(2))
+                If wEvent.Data(1) = MidiEvent.Controllers.Volume_COARSE Then Synth.msgSetChannelVolume(ChannelN, wEvent.Data(2))
+                If wEvent.Data(1) = MidiEvent.Controllers.Pan_position_COARSE Then Synth.msgSetChannelPan(ChannelN, wEvent.Data(2))
             Case MidiEvent.MidiEvent_Type.Patch
                 ' Data(1) is the bank and Data(2) the program. A bank the collection lacks falls
                 ' back to the General MIDI instrument on bank 0.

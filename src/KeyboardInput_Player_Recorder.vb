@@ -190,8 +190,8 @@ Public Class KeyboardInput_RecorderClass
     Public Sub AddEventsToChannel(wChannel As ChannelClass)
 
         For Each EventObj In eventsCol
-            ' Only events with a nonzero type are added to the channel.
-            If Util_EventsClass.GetEventType(EventObj) <> 0 Then
+            ' Only events of a known type are added to the channel.
+            If Util_EventsClass.GetEventType(EventObj) <> Util_EventsClass.EventTypeEnum.NONE Then
                 wChannel.Events.AddEvent(EventObj)
             End If
         Next

@@ -19,7 +19,7 @@ Module MainModule
             ActiveProject.DeactivateProject(frmMainObj)
         End If
         ActiveProject = New ProjectClass(Global_MidiOutputObj)
-        ActiveProject.KeyboardPreset = "Notes and Chords"
+        ActiveProject.KeyboardPreset = frmMain.DefaultKeyboardPreset
         ActiveProject.ActivateProject(frmMainObj)
 
         If frmTestObj IsNot Nothing Then

@@ -275,9 +275,8 @@ Public Class MidiApiClass
 
     Public Sub MuteChannel(ByVal Channel As Integer)
         If CompatibilityMode = False Then
-            ' Status &HB0 is a control change, and controller &H78 (120) is All Sound Off. It is
-            ' sent to this channel only.
-            dllmsgChannelCustom(Channel, &HB0, &H78, 0)
+            ' All Sound Off is sent to this channel only.
+            dllmsgChannelCustom(Channel, MidiEvent.MidiEvent_Type.Controller, MidiEvent.Controllers.All_Sound_Off, 0)
         Else
             MidiMuteChannel(Channel)
         End If
@@ -296,7 +295,7 @@ Public Class MidiApiClass
             ' keeps the unscaled value. For example, 127 at master 80 sends CInt(101.6) = 102. The
             ' compatibility branch sends the unscaled value, so the master volume has no effect in
             ' that mode.
-            dllmsgChannelCustom(Channel, &HB0, 7, CInt(Volume * (wMasterVolume / 100)))
+            dllmsgChannelCustom(Channel, MidiEvent.MidiEvent_Type.Controller, MidiEvent.Controllers.Volume_COARSE, CInt(Volume * (wMasterVolume / 100)))
         Else
             MidiSetChannelVolume(Channel, Volume)
         End If
@@ -306,7 +305,7 @@ Public Class MidiApiClass
         'Values from 0 to 127
         If CompatibilityMode = False Then
             ' Controller 10 is pan: in MIDI, 0 is hard left, 64 is centre and 127 is hard right.
-            dllmsgChannelCustom(Channel, &HB0, 10, Pan)
+            dllmsgChannelCustom(Channel, MidiEvent.MidiEvent_Type.Controller, MidiEvent.Controllers.Pan_position_COARSE, Pan)
         Else
             MidiSetChannelPan(Channel, Pan)
         End If

@@ -766,12 +766,10 @@ EXIT_DO:
                 Dim MidiPatch_B1 As Integer
                 Dim MidiPatch_B2 As Integer
                 Me.MidiOutput.util_GetPatchBytes(curChannel.PatchN, curChannel.isPercussion, MidiPatch_B1, MidiPatch_B2)
-                ' 176 + channel is Control Change, with controller 10 for pan and 7 for volume.
-                ' 192 + channel is Program Change.
-                AllEvents.Add(New MidiEvent(UniqueID.CurID, -4, 176 + MidiChannelN, 10, curChannel.Pan, 0)) 'pan
-                AllEvents.Add(New MidiEvent(UniqueID.CurID, -3, 176 + MidiChannelN, 7, curChannel.Volume, 0)) 'volume
-                AllEvents.Add(New MidiEvent(UniqueID.CurID, -3, 176 + MidiChannelN, 7, curChannel.Volume, 0)) 'volume
-                AllEvents.Add(New MidiEvent(UniqueID.CurID, -3, 192 + MidiChannelN, MidiPatch_B2, MidiPatch_B1, 0)) 'Patch
+                AllEvents.Add(New MidiEvent(UniqueID.CurID, -4, MidiEvent.MidiEvent_Type.Controller + MidiChannelN, MidiEvent.Controllers.Pan_position_COARSE, curChannel.Pan, 0)) 'pan
+                AllEvents.Add(New MidiEvent(UniqueID.CurID, -3, MidiEvent.MidiEvent_Type.Controller + MidiChannelN, MidiEvent.Controllers.Volume_COARSE, curChannel.Volume, 0)) 'volume
+                AllEvents.Add(New MidiEvent(UniqueID.CurID, -3, MidiEvent.MidiEvent_Type.Controller + MidiChannelN, MidiEvent.Controllers.Volume_COARSE, curChannel.Volume, 0)) 'volume
+                AllEvents.Add(New MidiEvent(UniqueID.CurID, -3, MidiEvent.MidiEvent_Type.Patch + MidiChannelN, MidiPatch_B2, MidiPatch_B1, 0)) 'Patch
 
                 'Add Events
                 curChannel.Events.Seek(0) 'reset position of channel events to 0
@@ -780,10 +778,9 @@ EXIT_DO:
                     Select Case Util_EventsClass.GetEventType(cEvent)
                         Case Util_EventsClass.EventTypeEnum.Note
                             With CType(cEvent, ChEvent_Note_Class)
-                                ' 144 + channel is note on and 128 + channel is note off; e.g.
-                                ' note on for channel 2 is 146. Note-off velocity is always 100.
-                                AllEvents.Add(New MidiEvent(UniqueID.CurID, .Stime, 144 + MidiChannelN, .MidiNoteN, .Volume, 0)) 'note on
-                                AllEvents.Add(New MidiEvent(UniqueID.CurID, .Stime + .Length, 128 + MidiChannelN, .MidiNoteN, 100, 0)) 'note off
+                                ' Note-off velocity is always 100.
+                                AllEvents.Add(New MidiEvent(UniqueID.CurID, .Stime, MidiEvent.MidiEvent_Type.NoteOn + MidiChannelN, .MidiNoteN, .Volume, 0)) 'note on
+                                AllEvents.Add(New MidiEvent(UniqueID.CurID, .Stime + .Length, MidiEvent.MidiEvent_Type.NoteOff + MidiChannelN, .MidiNoteN, 100, 0)) 'note off
                             End With
 
                         Case Util_EventsClass.EventTypeEnum.Chord
@@ -794,8 +791,8 @@ EXIT_DO:
                                     If Not cNote Is Nothing Then
                                         ' Chord tone times are relative to the chord's Stime, so
                                         ' the chord start is added.
-                                        AllEvents.Add(New MidiEvent(UniqueID.CurID, cNote.Stime + .Stime, 144 + MidiChannelN, cNote.MidiNoteN, cNote.Volume, 0)) 'note on
-                                        AllEvents.Add(New MidiEvent(UniqueID.CurID, cNote.Stime + cNote.Length + .Stime, 128 + MidiChannelN, cNote.MidiNoteN, 100, 0)) 'note off
+                                        AllEvents.Add(New MidiEvent(UniqueID.CurID, cNote.Stime + .Stime, MidiEvent.MidiEvent_Type.NoteOn + MidiChannelN, cNote.MidiNoteN, cNote.Volume, 0)) 'note on
+                                        AllEvents.Add(New MidiEvent(UniqueID.CurID, cNote.Stime + cNote.Length + .Stime, MidiEvent.MidiEvent_Type.NoteOff + MidiChannelN, cNote.MidiNoteN, 100, 0)) 'note off
                                     End If
                                 Next
                             End With
@@ -903,10 +900,9 @@ EXIT_DO:
                 If events Is Nothing Then
                     midif.CurrentTrack.wNoteOn(globalOffset + cEvent.MidiBeatN, 9, cEvent.SoundN, cEvent.Volume, False)
                 Else
-                    ' 153 is 144 + 9, a note on for channel 9.
                     events.Add(New MidiEvent(ID.CurID, 
                                                 globalOffset + cEvent.MidiBeatN, 
-                                                153, 
+                                                MidiEvent.MidiEvent_Type.NoteOn + 9, 
                                                 cEvent.SoundN, 
                                                 cEvent.Volume, 0)) '9 = channel 9 (percussion) 
                 End If
@@ -921,8 +917,7 @@ EXIT_DO:
                 If events Is Nothing Then
                     midif.CurrentTrack.wNoteOff(StopOffset, 9, i, 100, False)
                 Else
-                    ' 137 is 128 + 9, a note off for channel 9.
-                    events.Add(New MidiEvent(ID.CurID, StopOffset, 137, i, 100, 0))
+                    events.Add(New MidiEvent(ID.CurID, StopOffset, MidiEvent.MidiEvent_Type.NoteOff + 9, i, 100, 0))
                 End If
             End If
         Next

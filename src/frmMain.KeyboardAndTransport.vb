@@ -121,7 +121,7 @@ Partial Public Class frmMain
 
     Public Sub ActivateProject()
 
-        Me.Text = "Little Piano [" & System.IO.Path.GetFileNameWithoutExtension(ActiveProject.Filename) & "]"
+        Me.Text = AppTitle & " [" & System.IO.Path.GetFileNameWithoutExtension(ActiveProject.Filename) & "]"
 
         Dim w As ProjectClass = ActiveProject
 
@@ -667,13 +667,13 @@ Partial Public Class frmMain
 
     Private Sub BtnBack_Click(sender As System.Object, e As System.EventArgs) Handles BtnBack.Click
         ' Five seconds is converted to clock units before seeking.
-        ActiveProject.Seek(ActiveProject.Clock.CurTime - ActiveProject.Clock.Util_SecsToBeats(5))
+        ActiveProject.Seek(ActiveProject.Clock.CurTime - ActiveProject.Clock.Util_SecsToBeats(PositionJumpSECS))
         UpdateTimeDisplay()
 
     End Sub
 
     Private Sub BtnForward_Click(sender As System.Object, e As System.EventArgs) Handles BtnForward.Click
-        ActiveProject.Seek(ActiveProject.Clock.CurTime + ActiveProject.Clock.Util_SecsToBeats(5))
+        ActiveProject.Seek(ActiveProject.Clock.CurTime + ActiveProject.Clock.Util_SecsToBeats(PositionJumpSECS))
         UpdateTimeDisplay()
     End Sub
 

@@ -213,7 +213,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub project_FileNameChanged() Handles project.FileNameChanged
-        Me.Text = "Little Piano" & " [" & System.IO.Path.GetFileNameWithoutExtension(ActiveProject.Filename) & "]"
+        Me.Text = AppTitle & " [" & System.IO.Path.GetFileNameWithoutExtension(ActiveProject.Filename) & "]"
     End Sub
 
     Private Sub project_TempoChanged() Handles project.TempoChanged
@@ -244,8 +244,8 @@ Partial Public Class frmMain
 
             OpenFileDialog1.FileName = ""
             OpenFileDialog1.AddExtension = True
-            OpenFileDialog1.DefaultExt = Replace("*.lpiano", "*.", "")
-            OpenFileDialog1.Filter = "Little Piano Project|**.lpiano"
+            OpenFileDialog1.DefaultExt = Replace(ProjectsExtension, "*.", "")
+            OpenFileDialog1.Filter = ProjectsDescription & "|*" & ProjectsExtension
             OpenFileDialog1.RestoreDirectory = True
             OpenFileDialog1.CheckFileExists = True
             OpenFileDialog1.CheckPathExists = True
@@ -303,8 +303,8 @@ Partial Public Class frmMain
 
         SaveFileDialog1.Title = "Save As..."
         SaveFileDialog1.AddExtension = True
-        SaveFileDialog1.DefaultExt = Replace("*.lpiano", "*.", "")
-        SaveFileDialog1.Filter = "Little Piano Project|**.lpiano"
+        SaveFileDialog1.DefaultExt = Replace(ProjectsExtension, "*.", "")
+        SaveFileDialog1.Filter = ProjectsDescription & "|*" & ProjectsExtension
         SaveFileDialog1.RestoreDirectory = True
 
 
@@ -480,7 +480,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub AboutToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AboutToolStripMenuItem.Click
-        MsgBox("Little Piano v1.3  Full version" & vbCrLf & vbCrLf &
+        MsgBox(AppTitle & " v" & AppVersion & "  Full version" & vbCrLf & vbCrLf &
                "Registered to: " & App.Username & vbCrLf & vbCrLf &
                "Copyright © 2009-2022 John Doe", MsgBoxStyle.Information, "About")
 

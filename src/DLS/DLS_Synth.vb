@@ -270,7 +270,7 @@ Public Class DLS_Synth
         ElseIf Mode = SynthMode_ENUM.SeparateStreamPerChannelDECODE Then
             ' The mixer is created with the decode flag and takes in every channel's decode
             ' stream.
-            BassStreamHandle = BASS_Mixer_StreamCreate(SynthFreq, 2, &H200000)
+            BassStreamHandle = BASS_Mixer_StreamCreate(SynthFreq, 2, BASS_STREAM_DECODE)
             For I = 0 To TotalChannels
                 BASS_Mixer_StreamAddChannel(BassStreamHandle, Channels(I).BassStreamHandle, 0)
             Next
@@ -347,8 +347,7 @@ writesecelement:
         Dim WrittenChunk As Integer
         While Not Thread_EndFlag
             BASS_ChannelLock(BassStreamHandle, 1)
-            ' A length of 0 is BASS_DATA_AVAILABLE, which asks how many bytes are queued.
-            Dim length As Integer = BASS_ChannelGetData(BassStreamHandle, 0, 0) 'Bytes available on buffer
+            Dim length As Integer = BASS_ChannelGetData(BassStreamHandle, 0, BASS_DATA_AVAILABLE) 'Bytes available on buffer
             If length < 0 Then length = 0
             '-
             BASS_ChannelLock(BassStreamHandle, 0)
@@ -633,9 +632,9 @@ writesecelement:
             '-Create HSTREAM
             If OutputToBassStream Then
                 If RenderWriteMode Then
-                    ' &H200000 is BASS_STREAM_DECODE, so the stream is read by the mixer and not
-                    ' sent to the device. A proc of -1 makes it a push stream.
-                    pBassStreamHandle = BASS_StreamCreate(SynthFreq, 2, &H200000, -1, 0)
+                    ' A decode stream is read by the mixer and not sent to the device. A proc of -1
+                    ' makes it a push stream.
+                    pBassStreamHandle = BASS_StreamCreate(SynthFreq, 2, BASS_STREAM_DECODE, -1, 0)
                 Else
                     pBassStreamHandle = BASS_StreamCreate(SynthFreq, 2, 0, -1, 0)
                 End If
