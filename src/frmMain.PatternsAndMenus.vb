@@ -198,7 +198,7 @@ Partial Public Class frmMain
         Dim wIncrement As Single
         wIncrement = CType(CType(sender, Button).Tag, Double)
 
-        ActiveProject.BPM = ActiveProject.BPM + CType(wIncrement, Single)
+        ActiveProject.BPM = ActiveProject.BPM + wIncrement
     End Sub
 
     Private Sub LabelTempo_DoubleClick(sender As Object, e As EventArgs) Handles LabelTempo.DoubleClick

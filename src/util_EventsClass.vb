@@ -93,8 +93,7 @@ Partial Public Class Util_EventsClass
     ''' </summary>
     Function CreateExportData() As Util_EventsClass
         'clones the object
-        Dim retval As Util_EventsClass = Me.MemberwiseClone()
-        Return retval
+        Return Me.MemberwiseClone()
     End Function
 
     ''' <summary>
@@ -280,8 +279,7 @@ Partial Public Class Util_EventsClass
 
         For Each cEvent As Object In Me._oEvents
             If Not cEvent Is Nothing Then
-                Dim wTag As String = "Event"
-                xmlTextWriter.WriteStartElement(wTag)
+                xmlTextWriter.WriteStartElement("Event")
                 xmlTextWriter.WriteAttributeString("Item", curI)
                 Select Case Util_EventsClass.GetEventType(cEvent)
                     Case Util_EventsClass.EventTypeEnum.Note

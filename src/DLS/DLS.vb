@@ -24,17 +24,11 @@ Namespace DLS
 
 		Public Overrides Function ToString() As String
 
-			Dim usSRC As art1_Sources = Me.usSource
-			Dim usDST As art1_Destinations = Me.usDestination
-			Dim usTRN As art1_Transforms = Me.usTransform
-
-			Dim T As String = "Source     : " & System.Enum.GetName(usSRC.GetType, usSRC) & vbCrLf & _
+			Return "Source     : " & System.Enum.GetName(Me.usSource.GetType, Me.usSource) & vbCrLf & _
 												"Control    : " & System.Enum.GetName(Me.usControl.GetType, Me.usControl) & vbCrLf & _
-												"Destination: " & System.Enum.GetName(usDST.GetType, usDST) & vbCrLf & _
-												"Transform  : " & System.Enum.GetName(usTRN.GetType, usTRN) & vbCrLf & _
+												"Destination: " & System.Enum.GetName(Me.usDestination.GetType, Me.usDestination) & vbCrLf & _
+												"Transform  : " & System.Enum.GetName(Me.usTransform.GetType, Me.usTransform) & vbCrLf & _
 												"lScale     : " & Me.lScale
-
-			Return T
 
 		End Function
 
