@@ -666,7 +666,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub BtnBack_Click(sender As System.Object, e As System.EventArgs) Handles BtnBack.Click
-        ' Five seconds is converted to clock units before seeking.
+        ' The jump in seconds is converted to clock units before seeking.
         ActiveProject.Seek(ActiveProject.Clock.CurTime - ActiveProject.Clock.Util_SecsToBeats(PositionJumpSECS))
         UpdateTimeDisplay()
 
